@@ -672,10 +672,10 @@ Imports System.Text.RegularExpressions
                 Courier_data.Exponent = -Courier_data.Exponent
             End If
             If (Courier_data.Exponent > 99) Then
-                Courier_data.strNumber &= Chr(CInt(Courier_data.Exponent / 100 + AscW("0"c)))
+                Courier_data.strNumber &= Chr(Courier_data.Exponent \ 100 + AscW("0"c))
             End If
             If (Courier_data.Exponent > 9) Then
-                Courier_data.strNumber &= Chr(CInt((Courier_data.Exponent Mod 100) / 10 + AscW("0"c)))
+                Courier_data.strNumber &= Chr((Courier_data.Exponent Mod 100) \ 10 + AscW("0"c))
             End If
             Courier_data.strNumber &= Chr(Courier_data.Exponent Mod 10 + AscW("0"c))
         End If

@@ -30,6 +30,39 @@ Public MustInherit Class c32cs_block_transfer
     End Sub
 
     ''' <summary>
+    ''' Keeps the engine and address, reads the block transfer column from BF06 into mCol and
+    ''' attaches the engine's progress and data collection events. Gives False, and leaves every
+    ''' step disabled, when BF06 cannot be read.
+    ''' </summary>
+    Protected Function xfer_initialise(ByRef Engine As C32, ByVal Address As Byte) As Boolean
+        Dim pCourier_data() As Byte = {}, pCopier As New cdStdValue
+
+        If mInit Then xfer_dispose()
+        mEngine = Engine
+        mAddress = Address
+        If Read_cell_value(mEngine, mAddress, CELL_REF_BLOCK_XFER, pCourier_data) Then
+            mCol = CInt(pCopier.Decode_value(pCourier_data))
+            mData_wait = New Threading.EventWaitHandle(False, Threading.EventResetMode.AutoReset)
+            AddHandler mEngine.Progress, AddressOf xfer_handler_Progress
+            AddHandler mEngine.DataCollectionFinished, AddressOf xfer_handler_data_collection
+            mInit = True
+        End If
+        Return mInit
+    End Function
+
+    ''' <summary>
+    ''' Undoes xfer_initialise: detaches the engine events and disables every step.
+    ''' </summary>
+    Protected Sub xfer_dispose()
+        If mInit Then
+            RemoveHandler mEngine.Progress, AddressOf xfer_handler_Progress
+            RemoveHandler mEngine.DataCollectionFinished, AddressOf xfer_handler_data_collection
+            mData_wait.Close()
+            mInit = False
+        End If
+    End Sub
+
+    ''' <summary>
     ''' A domain is supported when its index falls inside the domain cell's string list and that
     ''' entry does not start with "Not Available". It is also False if the list cannot be read.
     ''' </summary>

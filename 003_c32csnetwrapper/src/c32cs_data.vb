@@ -18,10 +18,19 @@ Public Class c32cs_data
 
     End Sub
 
+    ''' <summary>
+    ''' Courier data type codes handed to Courier_formatter.Format_value. UINT_0x000D prints a
+    ''' number as four hex digits in brackets, for example a cell reference as [BF03].
+    ''' </summary>
+    Public Enum FORMAT_TYPE As Byte
+        UINT_0x000D = 68
+    End Enum
+
     Public Enum c32cs_data_ERROR
 
         'Unique C32CS layer error messages...
         ERR_OK = 0
+        ERR_NONE = 0
         ERR_GENERAL = 1
         ERR_BAD_FILE_FORMAT = 3
         ERR_COULD_NOT_SAVE = 4

@@ -26,6 +26,7 @@ Public MustInherit Class c32cs_records
     '********************************************************************************
     'Event data structures
     '********************************************************************************
+    <Serializable()> _
     Public Structure Event_data
         Implements ICloneable
 
@@ -128,8 +129,8 @@ Public MustInherit Class c32cs_records
                     date_array = CType(.Item(0), Integer())
                     time_array = CType(.Item(1), Integer())
                 End With
-                ' The date is parsed by Convert.ToDateTime under the current culture. CStr of a
-                ' midnight Date prints only the date part. The fourth time element is zero-padded
+                ' The date is built from day, month and year (a two-digit year from the byte). CStr
+                ' of a midnight Date prints only the date part. The fourth time element is zero-padded
                 ' to three digits and then right-padded to six, so 7 prints as "007000".
                 Return CStr(Convert.ToDateTime(date_array(0) & "/" & date_array(1) & "/" & date_array(2))) & _
                         "," & time_array(0).ToString("D2") & ":" & time_array(1).ToString("D2") & _
@@ -164,8 +165,8 @@ Public MustInherit Class c32cs_records
                     date_array = CType(.Item(0), Integer())
                     time_array = CType(.Item(1), Integer())
                 End With
-                ' The trigger date and time are built as text and parsed back with CType, so the
-                ' day and month order follows the current culture.
+                ' The trigger date and time are built as text in the current culture and parsed
+                ' back with CType in the same culture.
                 Dim return_date As Date = CType(Convert.ToDateTime(date_array(0) & "/" & date_array(1) & "/" & date_array(2)) & _
                         "," & time_array(0).ToString("D2") & ":" & time_array(1).ToString("D2") & _
                         ":" & time_array(2).ToString("D2") & "." & time_array(3).ToString("D3").PadRight(6, "0"c), Date)
@@ -365,11 +366,11 @@ Public MustInherit Class c32cs_records
                 Dim pos As Integer
                 Dim char_array() As Char
                 char_array = result_string.Trim("A"c).ToCharArray
-                ' Only the first non-digit is swapped for ".", so a decimal comma from the current
-                ' culture comes out as a point. Values that are not Double fall through to
-                ' ToString unchanged.
+                ' Only the first non-digit after any minus sign is swapped for ".", so a decimal
+                ' comma from the current culture comes out as a point. Values that are not Double
+                ' fall through to ToString unchanged.
                 For pos = 0 To char_array.Length - 1
-                    If Not Char.IsDigit(char_array(pos)) Then
+                    If Not Char.IsDigit(char_array(pos)) AndAlso char_array(pos) <> "-"c Then
                         char_array(pos) = "."c
                         Exit For
                     End If

@@ -47,6 +47,34 @@ Partial Public MustInherit Class c32cs_settings_transfer
     ' ****************************************************************************************************
     ' PROTECTED PROCEDURES
     ' ****************************************************************************************************
+    ''' <summary>
+    ''' Keeps the engine and address, makes the data wait handle and attaches the engine's progress
+    ''' and data collection events. Gives False when there is no engine.
+    ''' </summary>
+    Protected Function settings_initialise(ByRef Engine As C32, ByVal Address As Byte) As Boolean
+        If mInit Then settings_dispose()
+        If Engine Is Nothing Then Return False
+        mEngine = Engine
+        mAddress = Address
+        mData_wait = New System.Threading.EventWaitHandle(False, Threading.EventResetMode.AutoReset)
+        AddHandler mEngine.Progress, AddressOf settings_handler_Progress
+        AddHandler mEngine.DataCollectionFinished, AddressOf settings_handler_data_collection
+        mInit = True
+        Return mInit
+    End Function
+
+    ''' <summary>
+    ''' Undoes settings_initialise: detaches the engine events and disables the engine steps.
+    ''' </summary>
+    Protected Sub settings_dispose()
+        If mInit Then
+            RemoveHandler mEngine.Progress, AddressOf settings_handler_Progress
+            RemoveHandler mEngine.DataCollectionFinished, AddressOf settings_handler_data_collection
+            mData_wait.Close()
+            mInit = False
+        End If
+    End Sub
+
     Protected Sub settings_handler_Progress(ByVal CurrentStep As Object, ByVal TotalStep As Object)
         ' Raise the progress event
         Dim Progress_data As New c32cs_progress_data(m_Progress_text, Convert.ToInt64(CurrentStep), Convert.ToInt64(TotalStep))
@@ -531,6 +559,7 @@ Partial Public MustInherit Class c32cs_settings_transfer
         Abort_for_model_number_mismatch
     End Enum
 
+    <Serializable()> _
     Public Structure Settings_report
         Implements ICloneable
         Public Positive_result As Boolean

@@ -12,7 +12,6 @@ using Studio.Tools.CCT.View.Commands;
 using Studio.Tools.CCT.Data;
 
 using CurveGraphForm = Studio.Tools.CCT.View.GraphView.CurveGraphForm;
-using ChildForm = Studio.Tools.CCT.View.ChildForm;
 
 
 namespace Studio.Tools.CCT

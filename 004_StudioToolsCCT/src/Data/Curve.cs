@@ -17,8 +17,6 @@ using ZedGraph;
 using Studio.Tools.CCT.Data.Interface;
 using Studio.Tools.CCT.Data.Templates;
 using Studio.Tools.CCT.Data.FileOperations.Abstracts;
-using Studio.Tools.CCT.Data.FileOperations.Factory;
-using Studio.Tools.CCT.Data.Templates.Factory;
 using Studio.Tools.CCT.Data.FileOperations.Interfaces;
 
 using UserCurveTool.Languages;

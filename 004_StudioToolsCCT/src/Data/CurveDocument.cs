@@ -12,12 +12,7 @@ using System.Drawing;
 using UserCurveTool.Languages;
 using Studio.Tools.CCT.Data.Interface;
 using System.Data;
-using Studio.Tools.CCT.Data.FileOperations.Concrete;
-using UserCurveTool.Common;
-using UserCurveTool.Properties;
-using Studio.Format.Parsers.Concrete;
 
-using Studio.UI.Controls;
 
 namespace Studio.Tools.CCT.Data
 {
@@ -417,7 +412,7 @@ namespace Studio.Tools.CCT.Data
             {
                 return -1;
             }
-            Cv.SubDomain = (Studio.Format.Parsers.eCurveSubdomain)Idx;
+            Cv.SubDomain = (int)(Studio.Format.Parsers.eCurveSubdomain)Idx;
             return 0;
         }
 

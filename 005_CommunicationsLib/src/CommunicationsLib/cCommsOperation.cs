@@ -8,22 +8,22 @@ namespace CommunicationsLib
         public enum eOperation
         {
             NONE = 0,
-            UPLOAD,
-            DOWNLOAD,
+            comms_EXPORT,
+            comms_IMPORT,
             SWITCH_BANK,
             EXTRACT_BANK_DETAILS
         }
 
         public enum eUploadBufferSource
         {
-            ACTIVE = 0,
-            INACTIVE
+            ipsc_BUFFER_ADVERT = 0,
+            ipsc_BUFFER_EEPROM
         }
 
         public enum PRODUCT_TYPE
         {
-            Unknown = 0,
-            Px40 = 1,
+            UNKNOWN = 0,
+            COURIER = 1,
             Px30 = 2
         }
 

@@ -22,7 +22,7 @@ namespace CommunicationsLib
         public bool IsCSEd3WithoutSAT { get; set; }
         public eResponseCode PasswordEntryResult { get; set; }
 
-        public cHandlePasswordEntry(cCourierInstance CourierInstance, int IEDAddress, Form ownerForm, Dictionary<string, string> deviceInfo)
+        public cHandlePasswordEntry(cCourierInstance CourierInstance, int IEDAddress, Form ownerForm, Dictionary<string, string> deviceInfo = null)
         {
             m_IEDAddress = IEDAddress;
             m_CourierInstance = CourierInstance;

@@ -230,6 +230,19 @@ namespace Studio.Tools.CCT.Communication
     #endregion
 
     /// <summary>
+    /// Bits of the Type* flags as the dialog tests them: Enabled (NEREF, 1) makes a field follow
+    /// its check box, VisibleInProperties and EditableInProperties (PROHLIZECI, 4) show it and let
+    /// it be edited.
+    /// </summary>
+    public static class ParameterRequestType
+    {
+      public const int Enabled = 1;
+      public const int Visible = 2;
+      public const int VisibleInProperties = 4;
+      public const int EditableInProperties = 4;
+    }
+
+    /// <summary>
     /// Provede operaci AND nad zdrojovým a cílovým typem
     /// </summary>
     public static bool TestConnectionParameterType(int testedType, int patternType)
