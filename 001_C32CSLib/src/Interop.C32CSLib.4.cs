@@ -8,7 +8,7 @@ namespace C32CSLib
 	/// number: 0 for success, otherwise a C32CS or Courier code (for example 7 busy, 10 wrong
 	/// parameters, 529 no data). Out values come back through the ref parameters as boxed VARIANTs.
 	/// </summary>
-	[Guid("9A69E99D-E86F-455D-B971-355C1139963E"), TypeLibType(TypeLibTypeFlags.FDual | TypeLibTypeFlags.FDispatchable)]
+	[TypeLibType(TypeLibTypeFlags.FDual | TypeLibTypeFlags.FDispatchable)]
 	public interface IC32v2
 	{
 		/// <summary>

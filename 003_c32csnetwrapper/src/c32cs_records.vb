@@ -132,7 +132,7 @@ Public MustInherit Class c32cs_records
                 ' The date is built from day, month and year (a two-digit year from the byte). CStr
                 ' of a midnight Date prints only the date part. The fourth time element is zero-padded
                 ' to three digits and then right-padded to six, so 7 prints as "007000".
-                Return CStr(Convert.ToDateTime(date_array(0) & "/" & date_array(1) & "/" & date_array(2))) & _
+                Return CStr(DateSerial(date_array(2), date_array(1), date_array(0))) & _
                         "," & time_array(0).ToString("D2") & ":" & time_array(1).ToString("D2") & _
                         ":" & time_array(2).ToString("D2") & "." & time_array(3).ToString("D3").PadRight(6, "0"c)
             End Get
@@ -167,7 +167,7 @@ Public MustInherit Class c32cs_records
                 End With
                 ' The trigger date and time are built as text in the current culture and parsed
                 ' back with CType in the same culture.
-                Dim return_date As Date = CType(Convert.ToDateTime(date_array(0) & "/" & date_array(1) & "/" & date_array(2)) & _
+                Dim return_date As Date = CType(DateSerial(date_array(2), date_array(1), date_array(0)) & _
                         "," & time_array(0).ToString("D2") & ":" & time_array(1).ToString("D2") & _
                         ":" & time_array(2).ToString("D2") & "." & time_array(3).ToString("D3").PadRight(6, "0"c), Date)
                 Dim return_time As Date = return_date.AddMilliseconds(-total_time)

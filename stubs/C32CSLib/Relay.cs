@@ -25,7 +25,7 @@ namespace C32CSLib
         /// the cell has no value to read (an empty slot's reference).
         /// </summary>
         public byte[] Template;
-        public byte[] Min, Max, Step, Mult;
+        public byte[] Min, Max, Step;
         public string[] Strings;
         public bool Setting, Protected, Resettable, Selector;
     }
@@ -268,7 +268,7 @@ namespace C32CSLib
             }
             int u = Array.IndexOf(Units, unit);
             if (u < 0) throw new FormatException("unknown unit " + unit);
-            return new byte[] { 0x2C, 4, (byte)mantissa, (byte)(((mantissa >> 8) & 0x7F) | (v < 0 ? 0x80 : 0)), (byte)(exponent + 126), (byte)u };
+            return new byte[] { 0x2C, 4, (byte)mantissa, (byte)(((mantissa >> 8) & 0x7F) | (v < 0 ? 0x80L : 0L)), (byte)(exponent + 126), (byte)u };
         }
 
         static byte[] DateTimeValue(DateTime t)
@@ -370,7 +370,7 @@ namespace C32CSLib
                 min = Reencode(cell.Value, 0);
                 max = Reencode(cell.Value, count - 1);
             }
-            return new object[] { cell.Value ?? cell.Template ?? Null, min ?? Null, max ?? Null, cell.Step ?? Null, cell.Mult ?? Null };
+            return new object[] { cell.Value ?? cell.Template ?? Null, min ?? Null, max ?? Null, cell.Step ?? Null, Null };
         }
 
         /// <summary>
@@ -392,7 +392,8 @@ namespace C32CSLib
             if (cell == null) return NO_DATA;
             if (!cell.Setting) return NO_SETTING;
             if (cell.Protected && !passwordEntered) return NEED_PASSWORD;
-            if (cell.Value != null && value[0] != cell.Value[0]) return NO_VERIFY;
+            byte[] like = cell.Value ?? cell.Template;
+            if (like != null && value[0] != like[0]) return NO_VERIFY;
             double n = Decode(value);
             object[] limits = Limits(cell);
             double min = Decode((byte[])limits[1]), max = Decode((byte[])limits[2]);

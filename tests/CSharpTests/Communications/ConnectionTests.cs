@@ -11,7 +11,7 @@ namespace CSharpTests.Communications
     /// preferred connection, then on OK the parameters of the chosen scheme are filled from the
     /// dialog and stored.
     /// </summary>
-    [Collection("Forms")]
+    [Collection("Communications")]
     public class ConnectionTests
     {
         /// <summary>

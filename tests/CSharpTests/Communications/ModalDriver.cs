@@ -26,11 +26,6 @@ namespace CSharpTests.Communications
             mTimer.Start();
         }
 
-        public bool Done
-        {
-            get { return mSteps.Count == 0; }
-        }
-
         public void Dispose()
         {
             mTimer.Dispose();
@@ -45,7 +40,7 @@ namespace CSharpTests.Communications
         }
 
         /// <summary>
-        /// The open dialog of type T that is not yet in answered, or null.
+        /// The open dialog of type T that is not in answered yet, or null.
         /// </summary>
         public static T OpenDialog<T>(ICollection<Form> answered) where T : Form
         {

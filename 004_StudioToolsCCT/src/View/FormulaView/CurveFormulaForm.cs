@@ -302,25 +302,25 @@ namespace Studio.Tools.CCT.View.FormulaView
         private void InitializeComponent()
         {
             SuspendLayout();
-            mNameLabel = Place(this, new Label(), 10, 13, 110, 18);
-            mNameTextBox = Place(this, new TextBox(), 125, 10, 345, 20);
-            mExpressionLabel = Place(this, new Label(), 10, 41, 110, 18);
-            mExpressionTextBox = Place(this, new TextBox(), 125, 38, 345, 20);
-            mConstantsGrid = Place(this, new DataGridView(), 125, 66, 345, 130);
+            mNameLabel = Place(this, new Label(), 10, 13, 150, 18);
+            mNameTextBox = Place(this, new TextBox(), 165, 10, 305, 20);
+            mExpressionLabel = Place(this, new Label(), 10, 41, 150, 18);
+            mExpressionTextBox = Place(this, new TextBox(), 165, 38, 305, 20);
+            mConstantsGrid = Place(this, new DataGridView(), 165, 66, 305, 130);
             mConstantsGrid.Columns.Add("Constant", "Constant");
             mConstantsGrid.Columns.Add("Value", "Value");
             mConstantsGrid.Columns[0].ReadOnly = true;
             mConstantsGrid.AllowUserToAddRows = false;
             mConstantsGrid.AllowUserToDeleteRows = false;
             mConstantsGrid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill;
-            mCharacteristicLabel = Place(this, new Label(), 10, 207, 110, 18);
-            mCharacteristicComboBox = Place(this, new ComboBox(), 125, 204, 345, 21);
+            mCharacteristicLabel = Place(this, new Label(), 10, 207, 150, 18);
+            mCharacteristicComboBox = Place(this, new ComboBox(), 165, 204, 305, 21);
             mCharacteristicComboBox.DropDownStyle = ComboBoxStyle.DropDownList;
-            mTemplateLabel = Place(this, new Label(), 10, 235, 110, 18);
-            mTemplateComboBox = Place(this, new ComboBox(), 125, 232, 345, 21);
+            mTemplateLabel = Place(this, new Label(), 10, 235, 150, 18);
+            mTemplateComboBox = Place(this, new ComboBox(), 165, 232, 305, 21);
             mTemplateComboBox.DropDownStyle = ComboBoxStyle.DropDownList;
-            mCurveNameLabel = Place(this, new Label(), 10, 263, 110, 18);
-            mCurveNameTextBox = Place(this, new TextBox(), 125, 260, 345, 20);
+            mCurveNameLabel = Place(this, new Label(), 10, 263, 150, 18);
+            mCurveNameTextBox = Place(this, new TextBox(), 165, 260, 305, 20);
             mNewButton = Place(this, new Button(), 10, 295, 85, 23);
             mOpenButton = Place(this, new Button(), 100, 295, 85, 23);
             mSaveButton = Place(this, new Button(), 190, 295, 85, 23);
