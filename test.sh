@@ -4,7 +4,7 @@ set -u
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
 
-dotnet build UserCurveTool.sln -nologo -v q || { echo "0 passed, 1 failed"; exit 1; }
+dotnet build UserCurveTool.sln -nologo -v q -clp:ErrorsOnly || { echo "0 passed, 1 failed"; exit 1; }
 
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 passed=0; failed=0; status=0
