@@ -185,7 +185,6 @@ namespace WinFormsUI.Docking
                 DockPanel = dockPanel;
                 dockPanel.Add(this);
             }
-            Pane.Visible = true;
             Show();
         }
 

@@ -199,7 +199,7 @@ namespace Studio.Tools.CCT.Communication
                     break;
                 case ExecuteCommandTag.ChangeReferenceRecord:
                     ChangeReferenceRecord();
-                    if (TransferOperation.OperationResult == eResponseCode.ECOMMSOK)
+                    if (TransferOperation.OperationResult != eResponseCode.ECOMMSOK)
                     {
                         TransferResult = OperationResultTag.Failed;
                     }
@@ -227,7 +227,7 @@ namespace Studio.Tools.CCT.Communication
                   (UpcCommunication.VERSION_ADDRESS);
             if (result != 0)
             {
-               Curve.Model = string.Empty;
+               Curve.Version = string.Empty;
                return -1;
             }
             Curve.Version = ReceivedCellValue;

@@ -1524,7 +1524,7 @@ namespace Studio.Tools.CCT.Data
             // as well.
             if (label.Trim().CompareTo(parts[0].Trim() + ":") != 0)
             {
-                string message = string.Format("Label doesn't match to the required one. Found '{0}', required '{1}'.", label, parts[0].Trim());
+                string message = string.Format("Label doesn't match to the required one. Found '{0}', required '{1}'.", parts[0].Trim(), label);
                 throw new Exception(message);
             }
 

@@ -1,5 +1,6 @@
 using System.Windows.Forms;
 using CCTCommunicationsLib;
+using CSharpTests.Start;
 using Studio.Tools.CCT.Communication;
 using Xunit;
 using ConnectionType = Studio.Tools.CCT.Communication.ConnectionParametersAsSettings.ConnectionType;
@@ -9,7 +10,7 @@ namespace CSharpTests.Communications
     /// <summary>
     /// Device > Connection Configuration as CurveGraphForm runs it: DialogConnections on the
     /// preferred connection, then on OK the parameters of the chosen scheme are filled from the
-    /// dialog and stored.
+    /// dialog and stored. The dialogs run on the started program's UI thread (its language packs).
     /// </summary>
     [Collection("Communications")]
     public class ConnectionTests
@@ -25,46 +26,54 @@ namespace CSharpTests.Communications
         public void Dialog_PickEditRestoreOk_IsStoredAndReadBack(ConnectionType type)
         {
             string restoredResponse = null;
-            DialogResult result;
-            ConnectionParametersAsSettings chosen;
-            using (var dialog = new DialogConnections(ConnectionManager.GetPreferedConnectionParams(), 0, false))
+            bool editable = false;
+            DialogResult result = DialogResult.None;
+            ConnectionParametersAsSettings chosen = null;
+            ProgramHost.Invoke(() =>
             {
-                TextBox response = ModalDriver.Field<TextBox>(dialog, "boxResponseTime");
-                using (new ModalDriver(
-                    () =>
-                    {
-                        ModalDriver.Field<ComboBox>(dialog, "comboBox_Schemas").SelectedIndex = (int)type;
-                        response.Text = "1234";
-                        ModalDriver.Field<Button>(dialog, "button_ResetSchemaParameters").PerformClick();
-                        restoredResponse = response.Text;
-
-                        response.Text = "15000";
-                        ModalDriver.Field<TextBox>(dialog, "boxTryCount").Text = "4";
-                        if (type == ConnectionType.Ethernet)
-                        {
-                            ModalDriver.Field<NumericUpDown>(dialog, "boxRelayAddressEth").Value = 9;
-                            ModalDriver.Field<Control>(dialog, "mIPAddress").Text = "127.0.0.2";
-                            ModalDriver.Field<CheckBox>(dialog, "mCBFixedPort").Checked = true;
-                            ModalDriver.Field<TextBox>(dialog, "mFixedPort").Text = "50000";
-                        }
-                        else
-                        {
-                            ModalDriver.Field<NumericUpDown>(dialog, "boxRelayAddress").Value = 9;
-                            ModalDriver.Field<ComboBox>(dialog, "boxFraming").SelectedIndex = 0;
-                        }
-                        ModalDriver.Field<Button>(dialog, "buttonOK").PerformClick();
-                        return true;
-                    }))
+                using (var dialog = new DialogConnections(ConnectionManager.GetPreferedConnectionParams(), 0, false))
                 {
-                    result = dialog.ShowDialog();
+                    TextBox response = ModalDriver.Field<TextBox>(dialog, "boxResponseTime");
+                    using (new ModalDriver(
+                        () =>
+                        {
+                            ModalDriver.Field<ComboBox>(dialog, "comboBox_Schemas").SelectedIndex = (int)type;
+                            response.Text = "1234";
+                            ModalDriver.Field<Button>(dialog, "button_ResetSchemaParameters").PerformClick();
+                            restoredResponse = response.Text;
+
+                            editable = response.Enabled && ModalDriver.Field<Control>(dialog,
+                                type == ConnectionType.Ethernet ? "mIPAddress" : "boxFraming").Enabled;
+                            response.Text = "15000";
+                            ModalDriver.Field<TextBox>(dialog, "boxTryCount").Text = "4";
+                            if (type == ConnectionType.Ethernet)
+                            {
+                                ModalDriver.Field<NumericUpDown>(dialog, "boxRelayAddressEth").Value = 9;
+                                ModalDriver.Field<Control>(dialog, "mIPAddress").Text = "127.0.0.2";
+                                ModalDriver.Field<CheckBox>(dialog, "mCBFixedPort").Checked = true;
+                                ModalDriver.Field<TextBox>(dialog, "mFixedPort").Text = "50000";
+                            }
+                            else
+                            {
+                                ModalDriver.Field<NumericUpDown>(dialog, "boxRelayAddress").Value = 9;
+                                ModalDriver.Field<ComboBox>(dialog, "boxFraming").SelectedIndex = 0;
+                            }
+                            ModalDriver.Field<Button>(dialog, "buttonOK").PerformClick();
+                            return true;
+                        }))
+                    {
+                        result = dialog.ShowDialog();
+                    }
+                    chosen = ConnectionManager.GetConnectionParameters(dialog.ConnectionType);
+                    dialog.GetConnectionFromMembers(chosen);
                 }
-                chosen = ConnectionManager.GetConnectionParameters(dialog.ConnectionType);
-                dialog.GetConnectionFromMembers(chosen);
-            }
+                return 0;
+            });
             ConnectionManager.StoreConnection(chosen);
 
             Assert.Equal(DialogResult.OK, result);
             Assert.Equal("20000", restoredResponse);
+            Assert.True(editable);
             ConnectionParametersAsSettings back = ConnectionManager.GetPreferedConnectionParams();
             Assert.Equal(type, back.Type);
             Assert.Equal(9, back.DeviceAddress);
@@ -87,25 +96,31 @@ namespace CSharpTests.Communications
         public void Dialog_EmptyTransactionField_RefusesOk()
         {
             bool openAfterOk = false;
-            using (var dialog = new DialogConnections(ConnectionManager.GetPreferedConnectionParams(), 0, false))
+            DialogResult result = DialogResult.None;
+            ProgramHost.Invoke(() =>
             {
-                using (new ModalDriver(
-                    () =>
-                    {
-                        ModalDriver.Field<TextBox>(dialog, "boxTryCount").Text = string.Empty;
-                        ModalDriver.Field<Button>(dialog, "buttonOK").PerformClick();
-                        return true;
-                    },
-                    () =>
-                    {
-                        openAfterOk = dialog.Visible;
-                        ModalDriver.Field<Button>(dialog, "buttonCancel").PerformClick();
-                        return true;
-                    }))
+                using (var dialog = new DialogConnections(ConnectionManager.GetPreferedConnectionParams(), 0, false))
                 {
-                    Assert.Equal(DialogResult.Cancel, dialog.ShowDialog());
+                    using (new ModalDriver(
+                        () =>
+                        {
+                            ModalDriver.Field<TextBox>(dialog, "boxTryCount").Text = string.Empty;
+                            ModalDriver.Field<Button>(dialog, "buttonOK").PerformClick();
+                            return true;
+                        },
+                        () =>
+                        {
+                            openAfterOk = dialog.Visible;
+                            ModalDriver.Field<Button>(dialog, "buttonCancel").PerformClick();
+                            return true;
+                        }))
+                    {
+                        result = dialog.ShowDialog();
+                    }
                 }
-            }
+                return 0;
+            });
+            Assert.Equal(DialogResult.Cancel, result);
             Assert.True(openAfterOk);
         }
     }

@@ -2,21 +2,22 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using CCTCommunicationsLib;
 using CommunicationsLib;
+using CSharpTests.Start;
 using Xunit;
 
 namespace CSharpTests.Communications
 {
     /// <summary>
     /// The password entry of the send and extract jobs: cHandlePasswordEntry as
-    /// CommsOperationAsIEDTool calls it, with the user answering DeviceAuthenticationDialog.
+    /// CommsOperationAsIEDTool calls it on the started program's UI thread, with the user
+    /// answering DeviceAuthenticationDialog.
     /// </summary>
     [Collection("Communications")]
     public class PasswordEntryTests
     {
         /// <summary>
-        /// Runs the entry with an owner window open; each answer is typed into the next prompt
-        /// (null presses Cancel), and a prompt beyond them is cancelled. Gives the result and the
-        /// warnings the prompts showed.
+        /// Runs the entry; each answer is typed into the next prompt (null presses Cancel), and a
+        /// prompt beyond them is cancelled. Gives the result and the warnings the prompts showed.
         /// </summary>
         private static eResponseCode Enter(string relayPassword, List<string> warnings, params string[] answers)
         {
@@ -37,15 +38,16 @@ namespace CSharpTests.Communications
                     return true;
                 });
             }
-            using (var owner = new Form())
-            using (var courier = TestRelay.Open())
-            using (new ModalDriver(steps.ToArray()))
+            return ProgramHost.Invoke(() =>
             {
-                owner.Show();
-                var entry = new cHandlePasswordEntry(courier, 1, owner);
-                entry.Execute();
-                return entry.PasswordEntryResult;
-            }
+                using (var courier = TestRelay.Open())
+                using (new ModalDriver(steps.ToArray()))
+                {
+                    var entry = new cHandlePasswordEntry(courier, 1, ProgramHost.EnsureStarted());
+                    entry.Execute();
+                    return entry.PasswordEntryResult;
+                }
+            });
         }
 
         [Fact]

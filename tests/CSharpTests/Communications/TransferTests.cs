@@ -3,13 +3,15 @@ using System.Linq;
 using System.Text;
 using System.Windows.Forms;
 using CommunicationsLib;
+using CSharpTests.Start;
 using Xunit;
 
 namespace CSharpTests.Communications
 {
     /// <summary>
-    /// frmTransfer as CommsOperationAsIEDTool runs it after the password entry: eUPLOAD sends a
-    /// file to a relay slot, eDOWNLOAD extracts the slot into a file.
+    /// frmTransfer as CommsOperationAsIEDTool runs it after the password entry, on the started
+    /// program's UI thread: eUPLOAD sends a file to a relay slot, eDOWNLOAD extracts the slot into a
+    /// file.
     /// </summary>
     [Collection("Communications")]
     public class TransferTests
@@ -41,17 +43,19 @@ namespace CSharpTests.Communications
             File.WriteAllBytes(sent, header.Concat(Enumerable.Range(0, 300).Select(i => (byte)i)).ToArray());
 
             TestRelay.Load();
-            using (var owner = new Form())
-            using (var courier = TestRelay.Open())
+            var results = ProgramHost.Invoke(() =>
             {
-                owner.Show();
-                var entry = new cHandlePasswordEntry(courier, 1, owner);
-                entry.Execute();
-                Assert.Equal(eResponseCode.OK, entry.PasswordEntryResult);
-
-                Assert.Equal(eResponseCode.ECOMMSOK, Transfer(sent, frmTransfer.eTransferType.eUPLOAD, courier, owner));
-                Assert.Equal(eResponseCode.ECOMMSOK, Transfer(extracted, frmTransfer.eTransferType.eDOWNLOAD, courier, owner));
-            }
+                Form owner = ProgramHost.EnsureStarted();
+                using (var courier = TestRelay.Open())
+                {
+                    var entry = new cHandlePasswordEntry(courier, 1, owner);
+                    entry.Execute();
+                    return new[] { entry.PasswordEntryResult,
+                        Transfer(sent, frmTransfer.eTransferType.eUPLOAD, courier, owner),
+                        Transfer(extracted, frmTransfer.eTransferType.eDOWNLOAD, courier, owner) };
+                }
+            });
+            Assert.Equal(new[] { eResponseCode.OK, eResponseCode.ECOMMSOK, eResponseCode.ECOMMSOK }, results);
             Assert.Equal(File.ReadAllBytes(sent), File.ReadAllBytes(extracted));
         }
 
@@ -66,12 +70,13 @@ namespace CSharpTests.Communications
             File.WriteAllBytes(sent, Encoding.ASCII.GetBytes("VERSION: 2.0\n\x1A\x01\x02"));
 
             TestRelay.Load();
-            using (var owner = new Form())
-            using (var courier = TestRelay.Open())
+            Assert.Equal(eResponseCode.EPASSWORD_ERROR, ProgramHost.Invoke(() =>
             {
-                owner.Show();
-                Assert.Equal(eResponseCode.EPASSWORD_ERROR, Transfer(sent, frmTransfer.eTransferType.eUPLOAD, courier, owner));
-            }
+                using (var courier = TestRelay.Open())
+                {
+                    return Transfer(sent, frmTransfer.eTransferType.eUPLOAD, courier, ProgramHost.EnsureStarted());
+                }
+            }));
         }
     }
 }

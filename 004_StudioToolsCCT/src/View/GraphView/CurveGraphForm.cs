@@ -1516,7 +1516,7 @@ namespace Studio.Tools.CCT.View.GraphView
             if (Curveslist.SelectedItems.Count > 0)
             {
                 if (true == Curveslist.SelectedItems[0].GetBounds(ItemBoundsPortion.Entire).Contains(mousePosition)
-                    && 18 < mousePosition.X)
+                    && 18 < mousePosition.X && MouseButtons.None != Control.MouseButtons)
                 {
                     e.NewValue = e.CurrentValue;
                     CurveInfoForm.updateVisibilityAndStateViewCheckboxes();
