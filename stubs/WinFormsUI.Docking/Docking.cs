@@ -144,6 +144,7 @@ namespace WinFormsUI.Docking
     public class DockContent : Form
     {
         private string mTabText;
+        private bool mShownPending;
 
         public DockContent()
         {
@@ -186,6 +187,30 @@ namespace WinFormsUI.Docking
                 dockPanel.Add(this);
             }
             Show();
+        }
+
+        /// <summary>
+        /// Mono raises Shown as soon as a docked form is made visible, before its window exists and
+        /// before Load; Windows Forms raises it after Load. Shown is held back until then.
+        /// </summary>
+        protected override void OnShown(EventArgs e)
+        {
+            if (!IsHandleCreated)
+            {
+                mShownPending = true;
+                return;
+            }
+            base.OnShown(e);
+        }
+
+        protected override void OnLoad(EventArgs e)
+        {
+            base.OnLoad(e);
+            if (mShownPending)
+            {
+                mShownPending = false;
+                BeginInvoke(new MethodInvoker(() => base.OnShown(EventArgs.Empty)));
+            }
         }
 
         protected override void SetVisibleCore(bool value)

@@ -38,12 +38,24 @@ namespace Studio.Tools.CCT.View.FormulaView
         /// </summary>
         public bool ParentOpensFile { get; set; }
 
+        /// <summary>
+        /// The .xml file given on the command line, which CurveGraphForm_Shown opens the editor for;
+        /// the first editor shown without ParentOpensFile after it was given loads it.
+        /// </summary>
+        private static string sCommandLineFile;
+
         protected override void OnShown(EventArgs e)
         {
             base.OnShown(e);
+            string file = Array.Find(Environment.GetCommandLineArgs(), a => a.EndsWith(".xml", StringComparison.InvariantCultureIgnoreCase));
             if (ParentOpensFile && !OpenFormula())
             {
                 Close();
+            }
+            else if (!ParentOpensFile && File.Exists(file) && file != sCommandLineFile)
+            {
+                sCommandLineFile = file;
+                OpenFormula(file);
             }
         }
 
@@ -174,22 +186,22 @@ namespace Studio.Tools.CCT.View.FormulaView
             {
                 dialog.Filter = FormulaFilesFilter;
                 dialog.Title = LanguageResources.GetString("Open");
-                if (DialogResult.OK != dialog.ShowDialog(this))
-                {
-                    return false;
-                }
-
-                Formula formula = mDocument.NewFormula();
-                formula.FileName = Path.GetFileName(dialog.FileName);
-                formula.FileDirectory = Path.GetDirectoryName(dialog.FileName);
-                if (0 != formula.Open())
-                {
-                    return false;
-                }
-                formula.Modified = false;
-                SetFormula(formula);
-                return true;
+                return DialogResult.OK == dialog.ShowDialog(this) && OpenFormula(dialog.FileName);
             }
+        }
+
+        private bool OpenFormula(string path)
+        {
+            Formula formula = mDocument.NewFormula();
+            formula.FileName = Path.GetFileName(path);
+            formula.FileDirectory = Path.GetDirectoryName(path);
+            if (0 != formula.Open())
+            {
+                return false;
+            }
+            formula.Modified = false;
+            SetFormula(formula);
+            return true;
         }
 
         private void mSaveButton_Click(object sender, EventArgs e)

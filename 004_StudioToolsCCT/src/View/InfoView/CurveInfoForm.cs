@@ -105,6 +105,10 @@ namespace Studio.Tools.CCT.View.InfoView
             mTemplateComboBox.Enabled = isEditable;
             mColorButton.Enabled = isCurve;
             mShowPointsCheckBox.Enabled = isCurve;
+            if (!isCurve)
+            {
+                DisableShowViewButtons();
+            }
             SelectTemplateInCombo();
             updateVisibilityAndStateViewCheckboxes();
 
@@ -284,6 +288,7 @@ namespace Studio.Tools.CCT.View.InfoView
             mShowProductViewCheckBox.Text = rm.GetString("ShowProductView");
             mPointsGrid.Columns[0].HeaderText = rm.GetString("GridViewPointsQColumn");
             mPointsGrid.Columns[1].HeaderText = rm.GetString("GridViewPointsTColumn");
+            mPointsGrid.Invalidate();
 
             // Template names follow the language, so the list is filled again.
             bool updating = mUpdating;

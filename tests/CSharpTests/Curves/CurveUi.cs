@@ -1,0 +1,184 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using CSharpTests.Communications;
+using CSharpTests.Start;
+using Studio.Tools.CCT.Data;
+using Studio.Tools.CCT.View.GraphView;
+using WinFormsUI.Docking;
+using Xunit;
+
+namespace CSharpTests.Curves
+{
+    [CollectionDefinition("Curves")]
+    public class CurvesCollection : ICollectionFixture<ProgramFixture> { }
+
+    /// <summary>
+    /// Test scaffolding for the curve jobs: acts on the started program's graph form on its UI
+    /// thread and answers the dialogs a job opens (message boxes, file dialogs, the program's own
+    /// forms) as a user would, one step per timer tick.
+    /// </summary>
+    internal static class CurveUi
+    {
+        public static CurveGraphForm Graph
+        {
+            get
+            {
+                return ProgramHost.Invoke(() => ProgramHost.EnsureStarted().Controls.OfType<DockPanel>().Single()
+                    .Controls.OfType<DockPane>().SelectMany(p => p.Controls.OfType<CurveGraphForm>()).Single());
+            }
+        }
+
+        public static CurveDocument Document
+        {
+            get { return Graph.Document; }
+        }
+
+        /// <summary>
+        /// Runs the action on the program's thread while the steps answer what it opens; fails when
+        /// it does not end within a minute or a step was left unplayed.
+        /// </summary>
+        public static T Run<T>(Func<T> action, params Func<bool>[] steps)
+        {
+            return Run(action, true, steps);
+        }
+
+        private static T Run<T>(Func<T> action, bool playAll, Func<bool>[] steps)
+        {
+            int played = 0;
+            var counted = steps.Select(s => (Func<bool>)(() => s() && ++played > 0)).ToArray();
+            var main = ProgramHost.EnsureStarted();
+            IAsyncResult call = main.BeginInvoke((Func<T>)(() =>
+            {
+                using (new ModalDriver(counted))
+                {
+                    return action();
+                }
+            }));
+            Assert.True(call.AsyncWaitHandle.WaitOne(TimeSpan.FromMinutes(1)), "The job did not end.");
+            T result = (T)main.EndInvoke(call);
+            Assert.True(!playAll || steps.Length == played, "A dialog the job should open did not open.");
+            return result;
+        }
+
+        public static void Run(Action action, params Func<bool>[] steps)
+        {
+            Run(() => { action(); return 0; }, steps);
+        }
+
+        /// <summary>
+        /// Clicks a menu item of the graph form, as the designer named it.
+        /// </summary>
+        public static void Click(string menuItem, params Func<bool>[] steps)
+        {
+            Run(() => ModalDriver.Field<ToolStripItem>(Graph, menuItem).PerformClick(), steps);
+        }
+
+        public static T Field<T>(object owner, string name)
+        {
+            return ModalDriver.Field<T>(owner, name);
+        }
+
+        /// <summary>
+        /// Calls a private method of the object (a handler the form attaches to its controls).
+        /// </summary>
+        public static object Call(object target, string method, params object[] args)
+        {
+            return target.GetType().GetMethod(method, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(target, args);
+        }
+
+        /// <summary>
+        /// Open top-level form of type T not handled before, or null.
+        /// </summary>
+        public static T Open<T>(string typeName = null) where T : Form
+        {
+            return Application.OpenForms.Cast<Form>().OfType<T>().LastOrDefault(f => f.Visible
+                && (null == typeName || f.GetType().Name == typeName));
+        }
+
+        /// <summary>
+        /// Step: the next message box is answered with the button giving the result; its text is
+        /// added to the list.
+        /// </summary>
+        public static Func<bool> Answer(DialogResult result, List<string> texts = null)
+        {
+            return () =>
+            {
+                var box = Open<Form>("MessageBoxForm");
+                if (null == box)
+                    return false;
+                if (null != texts)
+                    texts.Add(Field<string>(box, "msgbox_text"));
+                Field<Button[]>(box, "buttons").First(b => null != b && b.DialogResult == result).PerformClick();
+                return true;
+            };
+        }
+
+        /// <summary>
+        /// Step: the open dialog (file, colour, page setup, print) of type T gets the action on its
+        /// component, e.g. the path typed and Open or Save pressed.
+        /// </summary>
+        public static Func<bool> OnDialog<T>(Action<T> act) where T : CommonDialog
+        {
+            return () =>
+            {
+                var form = Open<Form>("DialogForm");
+                T dialog = null == form ? null : form.GetType().GetField("owner", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form) as T;
+                if (null == dialog)
+                    return false;
+                act(dialog);
+                return true;
+            };
+        }
+
+        public static Func<bool> ChooseFile(string path)
+        {
+            return OnDialog<FileDialog>(d =>
+            {
+                Field<ComboBox>(d, "fileNameComboBox").Text = path;
+                Field<Button>(d, "openSaveButton").PerformClick();
+            });
+        }
+
+        /// <summary>
+        /// Step: acts on the program's open form of type T.
+        /// </summary>
+        public static Func<bool> OnForm<T>(Action<T> act) where T : Form
+        {
+            return () =>
+            {
+                var form = Open<T>();
+                if (null == form)
+                    return false;
+                act(form);
+                return true;
+            };
+        }
+
+        /// <summary>
+        /// Closes every curve through File > Close Curve, answering No to saving it.
+        /// </summary>
+        public static void CloseAll()
+        {
+            var list = Field<ListView>(Graph, "Curveslist");
+            while (ProgramHost.Invoke(() => list.Items.Count) > 0)
+            {
+                Run(() => list.Items[0].Selected = true);
+                Run(() => Field<ToolStripItem>(Graph, "menuItem_File_CloseCurve").PerformClick(), false, new[] { Answer(DialogResult.No) });
+            }
+        }
+
+        /// <summary>
+        /// A fresh folder for the files of one test.
+        /// </summary>
+        public static string TempDir()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "CurvesTests", Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            return dir;
+        }
+    }
+}
