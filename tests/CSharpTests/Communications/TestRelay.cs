@@ -8,6 +8,9 @@ using Xunit;
 
 namespace CSharpTests.Communications
 {
+    [CollectionDefinition("Communications")]
+    public class CommunicationsCollection : ICollectionFixture<CSharpTests.Start.ProgramFixture> { }
+
     /// <summary>
     /// Test scaffolding: a fresh simulated relay (stubs/C32CSLib, relay.txt) and a courier
     /// instance opened on the front serial connection, as the send and extract jobs open it.

@@ -167,7 +167,7 @@ namespace CSharpTests.Curves
             while (ProgramHost.Invoke(() => list.Items.Count) > 0)
             {
                 Run(() => list.Items[0].Selected = true);
-                Run(() => Field<ToolStripItem>(Graph, "menuItem_File_CloseCurve").PerformClick(), false, new[] { Answer(DialogResult.No) });
+                Run(() => { Field<ToolStripItem>(Graph, "menuItem_File_CloseCurve").PerformClick(); return 0; }, false, new[] { Answer(DialogResult.No) });
             }
         }
 
