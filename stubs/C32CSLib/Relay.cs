@@ -336,7 +336,7 @@ namespace C32CSLib
 
         /// <summary>
         /// Shows the selected slot's version and reference in the version and reference cells
-        /// (no value when there is no slot or no reference).
+        /// (no value when there is no slot; a slot without a reference shows blank text).
         /// </summary>
         void RefreshSlotCells()
         {
@@ -345,7 +345,7 @@ namespace C32CSLib
             Slot slot = col < 0 ? null : SelectedSlot;
             if (version != null) version.Value = slot == null ? null : Reencode(version.Value ?? version.Min ?? Integer(0x24, 2, 0), slot.Version);
             if (reference != null)
-                reference.Value = slot == null || slot.Reference.Length == 0 ? null
+                reference.Value = slot == null ? null
                     : Pack(0x18, Latin(slot.Reference.PadRight(16).Substring(0, Math.Max(16, slot.Reference.Length))));
             mPending = null;
         }

@@ -1,8 +1,10 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using CSharpTests.Communications;
 using CSharpTests.Start;
@@ -46,7 +48,11 @@ namespace CSharpTests.Curves
             return Run(action, true, steps);
         }
 
-        private static T Run<T>(Func<T> action, bool playAll, Func<bool>[] steps)
+        /// <summary>
+        /// As Run; with playAll false a step may stay unplayed (a dialog that opens only on some
+        /// machines or in some states).
+        /// </summary>
+        public static T Run<T>(Func<T> action, bool playAll, params Func<bool>[] steps)
         {
             int played = 0;
             var counted = steps.Select(s => (Func<bool>)(() => s() && ++played > 0)).ToArray();
@@ -74,12 +80,20 @@ namespace CSharpTests.Curves
         /// </summary>
         public static void Click(string menuItem, params Func<bool>[] steps)
         {
-            Run(() => ModalDriver.Field<ToolStripItem>(Graph, menuItem).PerformClick(), steps);
+            Run(() => Field<ToolStripItem>(Graph, menuItem).PerformClick(), steps);
         }
 
+        /// <summary>
+        /// A private field of the object or of one of its base classes (a form's controls).
+        /// </summary>
         public static T Field<T>(object owner, string name)
         {
-            return ModalDriver.Field<T>(owner, name);
+            for (Type type = owner.GetType(); ; type = type.BaseType)
+            {
+                FieldInfo field = type.GetField(name, BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.DeclaredOnly);
+                if (null != field)
+                    return (T)field.GetValue(owner);
+            }
         }
 
         /// <summary>
@@ -112,7 +126,7 @@ namespace CSharpTests.Curves
                     return false;
                 if (null != texts)
                     texts.Add(Field<string>(box, "msgbox_text"));
-                Field<Button[]>(box, "buttons").First(b => null != b && b.DialogResult == result).PerformClick();
+                Field<Button[]>(box, "buttons").First(b => null != b && b.Text.Replace("&", "") == result.ToString()).PerformClick();
                 return true;
             };
         }
@@ -144,18 +158,57 @@ namespace CSharpTests.Curves
         }
 
         /// <summary>
-        /// Step: acts on the program's open form of type T.
+        /// Step: acts on the program's open form of type T; done when the action returns true.
         /// </summary>
-        public static Func<bool> OnForm<T>(Action<T> act) where T : Form
+        public static Func<bool> OnForm<T>(Func<T, bool> act) where T : Form
         {
             return () =>
             {
                 var form = Open<T>();
-                if (null == form)
-                    return false;
-                act(form);
-                return true;
+                return null != form && act(form);
             };
+        }
+
+        /// <summary>
+        /// Runs the action after the current step, so a step does not wait inside the dialog the
+        /// action opens.
+        /// </summary>
+        public static void Later(Action action)
+        {
+            ProgramHost.EnsureStarted().BeginInvoke(action);
+        }
+
+        [DllImport("__Internal")]
+        private static extern int mono_runtime_set_main_args(int argc, string[] argv);
+
+        /// <summary>
+        /// Runs CurveGraphForm_Shown as when the program is started with the file argument, then
+        /// gives the program its plain command line back.
+        /// </summary>
+        public static void StartWithArgument(string file, params Func<bool>[] steps)
+        {
+            mono_runtime_set_main_args(2, new[] { ProgramHost.ProgramPath, file });
+            try
+            {
+                Run(() => Call(Graph, "CurveGraphForm_Shown", Graph, EventArgs.Empty), steps);
+            }
+            finally
+            {
+                mono_runtime_set_main_args(1, new[] { ProgramHost.ProgramPath });
+            }
+        }
+
+        /// <summary>
+        /// Writes a user CSV as the input table writer lays it out (header, Ctrl+Z, count, "Q,T").
+        /// </summary>
+        public static string UserCsv(string path, string version, int count, params double[] xy)
+        {
+            var lines = new List<string> { "APP: Courier", "TYPE: User Curve", "FORMAT: 1.0", "MODEL: ", "VERSION: " + version,
+                "DOMAIN: 6", "SUBDOMAIN: 0", "REFERENCE: Typed", "DESCRIPTION: from a test", "", "\x1a", count.ToString() };
+            for (int i = 0; i < xy.Length; i += 2)
+                lines.Add(string.Format(CultureInfo.InvariantCulture, "{0},{1}", xy[i], xy[i + 1]));
+            File.WriteAllText(path, string.Join("\n", lines) + "\n");
+            return path;
         }
 
         /// <summary>

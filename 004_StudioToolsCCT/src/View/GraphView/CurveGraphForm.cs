@@ -1506,9 +1506,10 @@ namespace Studio.Tools.CCT.View.GraphView
         }
 
         /// <summary>
-        /// A check change made while the mouse is over the selected row and more than 18 pixels
-        /// from the list's left edge is reverted. Only clicks near the checkbox toggle plotting;
-        /// other clicks refresh the info form instead.
+        /// A check change made while a mouse button is down over the selected row and more than 18
+        /// pixels from the list's left edge is reverted. Only clicks near the checkbox toggle
+        /// plotting; other clicks refresh the info form instead. Changes made by code (a menu item
+        /// released over the row) pass.
         /// </summary>
         private void Curveslist_ItemCheck(object sender, ItemCheckEventArgs e)
         {
