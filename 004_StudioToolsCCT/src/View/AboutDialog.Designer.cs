@@ -73,7 +73,7 @@ namespace Studio.Tools.CCT.View
             this.mProductNameLabel.Font = new System.Drawing.Font("Tahoma", 12F, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, ((byte)(238)));
             this.mProductNameLabel.Location = new System.Drawing.Point(108, 95);
             this.mProductNameLabel.Margin = new System.Windows.Forms.Padding(0, 0, 3, 0);
-            this.mProductNameLabel.MaximumSize = new System.Drawing.Size(0, 17);
+            this.mProductNameLabel.MaximumSize = new System.Drawing.Size(0, 20);
             this.mProductNameLabel.Name = "mProductNameLabel";
             this.mProductNameLabel.Size = new System.Drawing.Size(424, 17);
             this.mProductNameLabel.TabIndex = 19;

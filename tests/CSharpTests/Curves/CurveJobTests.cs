@@ -33,6 +33,7 @@ namespace CSharpTests.Curves
         public void Dispose()
         {
             CloseAll();
+            DeleteDir(mDir);
         }
 
         private static Template TemplateById(string id)
@@ -195,11 +196,11 @@ namespace CSharpTests.Curves
         [Fact]
         public void OpenInputTable_UserCsvAndProductCrvLoadAndDraw_BadFilesGiveTheirMessages()
         {
-            string csv = UserCsv(Path.Combine(mDir, "user.csv"), "1.0", 3, 1, 8, 4, 2, 20, 1);
+            string csv = UserCsv(Path.Combine(mDir, "user.csv"), 3, 1, 8, 4, 2, 20, 1);
             File.Copy(csv, Path.Combine(mDir, "copy.csv"));
             string badHeader = Path.Combine(mDir, "bad.csv");
             File.WriteAllText(badHeader, File.ReadAllText(csv).Replace("TYPE:", "KIND:"));
-            string badCount = UserCsv(Path.Combine(mDir, "count.csv"), "1.0", 4, 1, 8, 4, 2, 20, 1);
+            string badCount = UserCsv(Path.Combine(mDir, "count.csv"), 4, 1, 8, 4, 2, 20, 1);
             Click("mContextMenu_InputTable", ChooseFile(csv));
             Curve user = Document.CurrentSelection;
             Assert.Equal(new[] { 1d, 4, 20 }, user.Points.Select(p => p.X));
@@ -348,6 +349,7 @@ namespace CSharpTests.Curves
         [Fact]
         public void PageSetupPrintPreviewAndPrint_DialogsOpen_PreviewShowsTheGraphsPage()
         {
+            Assert.True(new PrinterSettings().IsValid, "The preview needs a printer queue (CUPS) on this machine.");
             Generate("Printed");
             Click("menuItem_File_PageSetup", OnDialog<PageSetupDialog>(d => Field<Button>(d, "button_cancel").PerformClick()));
             Click("menuItem_File_Print", OnDialog<PrintDialog>(d => Field<Button>(d, "cancel_button").PerformClick()));

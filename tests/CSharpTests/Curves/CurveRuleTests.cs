@@ -18,9 +18,14 @@ namespace CSharpTests.Curves
     /// file formats with the CRV's CRC, and template reading with its error codes.
     /// </summary>
     [Collection("Curves")]
-    public class CurveRuleTests
+    public class CurveRuleTests : IDisposable
     {
         private readonly string mDir = TempDir();
+
+        public void Dispose()
+        {
+            DeleteDir(mDir);
+        }
 
         /// <summary>
         /// A curve of the program's document on the template, with the points (Q, T, Q, T, ...).

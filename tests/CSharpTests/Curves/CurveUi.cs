@@ -105,7 +105,7 @@ namespace CSharpTests.Curves
         }
 
         /// <summary>
-        /// Open top-level form of type T not handled before, or null.
+        /// The last visible form of type T (and of the given type name), or null.
         /// </summary>
         public static T Open<T>(string typeName = null) where T : Form
         {
@@ -201,9 +201,9 @@ namespace CSharpTests.Curves
         /// <summary>
         /// Writes a user CSV as the input table writer lays it out (header, Ctrl+Z, count, "Q,T").
         /// </summary>
-        public static string UserCsv(string path, string version, int count, params double[] xy)
+        public static string UserCsv(string path, int count, params double[] xy)
         {
-            var lines = new List<string> { "APP: Courier", "TYPE: User Curve", "FORMAT: 1.0", "MODEL: ", "VERSION: " + version,
+            var lines = new List<string> { "APP: Courier", "TYPE: User Curve", "FORMAT: 1.0", "MODEL: ", "VERSION: 1.0",
                 "DOMAIN: 6", "SUBDOMAIN: 0", "REFERENCE: Typed", "DESCRIPTION: from a test", "", "\x1a", count.ToString() };
             for (int i = 0; i < xy.Length; i += 2)
                 lines.Add(string.Format(CultureInfo.InvariantCulture, "{0},{1}", xy[i], xy[i + 1]));
@@ -217,7 +217,7 @@ namespace CSharpTests.Curves
         public static void CloseAll()
         {
             var list = Field<ListView>(Graph, "Curveslist");
-            while (ProgramHost.Invoke(() => list.Items.Count) > 0)
+            for (int n = 0; n < 20 && ProgramHost.Invoke(() => list.Items.Count) > 0; n++)
             {
                 Run(() => list.Items[0].Selected = true);
                 Run(() => { Field<ToolStripItem>(Graph, "menuItem_File_CloseCurve").PerformClick(); return 0; }, false, new[] { Answer(DialogResult.No) });
@@ -232,6 +232,18 @@ namespace CSharpTests.Curves
             string dir = Path.Combine(Path.GetTempPath(), "CurvesTests", Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(dir);
             return dir;
+        }
+
+        public static void DeleteDir(string dir)
+        {
+            try
+            {
+                Directory.Delete(dir, true);
+            }
+            catch (IOException)
+            {
+                // A curve's product view may still hold its file.
+            }
         }
     }
 }
