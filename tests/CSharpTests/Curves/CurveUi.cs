@@ -148,13 +148,19 @@ namespace CSharpTests.Curves
             };
         }
 
+        /// <summary>
+        /// Step: the path typed into the open file dialog and Open or Save pressed. A box the
+        /// dialog shows first (mono's: its last folder is gone and there is no desktop folder) is
+        /// closed with OK.
+        /// </summary>
         public static Func<bool> ChooseFile(string path)
         {
-            return OnDialog<FileDialog>(d =>
+            Func<bool> choose = OnDialog<FileDialog>(d =>
             {
                 Field<ComboBox>(d, "fileNameComboBox").Text = path;
                 Field<Button>(d, "openSaveButton").PerformClick();
             });
+            return () => !Answer(DialogResult.OK)() && choose();
         }
 
         /// <summary>

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using System.Windows.Forms;
 using CCTCommunicationsLib;
 using CSharpTests.Communications;
@@ -93,16 +92,14 @@ namespace CSharpTests.Device
         }
 
         /// <summary>
-        /// Step: the file dialog gets the path typed and Save pressed.
+        /// Step: the save dialog gets the path typed and Save pressed. Mono's file dialog opens in
+        /// the folder it used last, even in another run; when that folder is gone it says so
+        /// first, and that box is answered.
         /// </summary>
         private static Func<bool> SaveAs(string path)
         {
-            return OnDialog<FileDialog>(d =>
-            {
-                Func<string, object> field = name => typeof(FileDialog).GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(d);
-                ((ComboBox)field("fileNameComboBox")).Text = path;
-                ((Button)field("openSaveButton")).PerformClick();
-            });
+            Func<bool> gone = Answer(DialogResult.OK), choose = ChooseFile(path);
+            return () => !gone() && choose();
         }
 
         /// <summary>
