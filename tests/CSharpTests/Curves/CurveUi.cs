@@ -149,18 +149,21 @@ namespace CSharpTests.Curves
         }
 
         /// <summary>
-        /// Step: the path typed into the open file dialog and Open or Save pressed. A box the
-        /// dialog shows first (mono's: its last folder is gone and there is no desktop folder) is
-        /// closed with OK.
+        /// Step: in the open file dialog the file's folder is typed and opened, then the path typed
+        /// and Open or Save pressed (going to the folder first keeps mono's dialog from refusing
+        /// the path when its remembered folder is gone).
         /// </summary>
         public static Func<bool> ChooseFile(string path)
         {
-            Func<bool> choose = OnDialog<FileDialog>(d =>
+            return OnDialog<FileDialog>(d =>
             {
-                Field<ComboBox>(d, "fileNameComboBox").Text = path;
-                Field<Button>(d, "openSaveButton").PerformClick();
+                var name = Field<ComboBox>(d, "fileNameComboBox");
+                var open = Field<Button>(d, "openSaveButton");
+                name.Text = Path.GetDirectoryName(path);
+                open.PerformClick();
+                name.Text = path;
+                Later(() => open.PerformClick());
             });
-            return () => !Answer(DialogResult.OK)() && choose();
         }
 
         /// <summary>
