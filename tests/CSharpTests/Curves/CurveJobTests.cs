@@ -6,7 +6,6 @@ using System.IO;
 using System.Linq;
 using System.Windows.Forms;
 using CSharpTests.Start;
-using Studio.Tools.CCT;
 using Studio.Tools.CCT.Data;
 using Studio.Tools.CCT.Data.FileOperations;
 using Studio.Tools.CCT.Data.Interface;

@@ -149,20 +149,18 @@ namespace CSharpTests.Curves
         }
 
         /// <summary>
-        /// Step: in the open file dialog the file's folder is typed and opened, then the path typed
-        /// and Open or Save pressed (going to the folder first keeps mono's dialog from refusing
-        /// the path when its remembered folder is gone).
+        /// Step: the open file dialog goes to the file's folder, then the path is typed and Open or
+        /// Save pressed (going to the folder first keeps mono's dialog from refusing the path when
+        /// the folder it remembers is gone).
         /// </summary>
         public static Func<bool> ChooseFile(string path)
         {
             return OnDialog<FileDialog>(d =>
             {
-                var name = Field<ComboBox>(d, "fileNameComboBox");
-                var open = Field<Button>(d, "openSaveButton");
-                name.Text = Path.GetDirectoryName(path);
-                open.PerformClick();
-                name.Text = path;
-                Later(() => open.PerformClick());
+                object view = Field<object>(d, "mwfFileView");
+                view.GetType().GetMethod("ChangeDirectory", new[] { typeof(object), typeof(string) }).Invoke(view, new object[] { null, Path.GetDirectoryName(path) });
+                Field<ComboBox>(d, "fileNameComboBox").Text = path;
+                Later(() => Field<Button>(d, "openSaveButton").PerformClick());
             });
         }
 

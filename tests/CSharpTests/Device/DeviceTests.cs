@@ -92,17 +92,6 @@ namespace CSharpTests.Device
         }
 
         /// <summary>
-        /// Step: the save dialog gets the path typed and Save pressed. Mono's file dialog opens in
-        /// the folder it used last, even in another run; when that folder is gone it says so
-        /// first, and that box is answered.
-        /// </summary>
-        private static Func<bool> SaveAs(string path)
-        {
-            Func<bool> gone = Answer(DialogResult.OK), choose = ChooseFile(path);
-            return () => !gone() && choose();
-        }
-
-        /// <summary>
         /// Step on SendCurveForm: picks Curve n and presses Get Curve Ref.
         /// </summary>
         private static Func<bool> GetCurveRef(int n)
@@ -159,7 +148,10 @@ namespace CSharpTests.Device
             Assert.Equal(new[] { "False  2.0", "True  1.0", "True Sent 1.0" }, seen);
 
             string file = Path.Combine(TempDir(), "extracted.crv");
-            Click("menuItem_Device_ExtractCurve_Curve2", SaveAs(file), Answer(DialogResult.OK, messages));
+            // Mono's file dialog opens in the folder it used last, even in an earlier run; that may
+            // be gone (a test's temporary folder), so the dialog starts in this test's folder.
+            Field<FileDialog>(Graph, "saveCurveDialogOnlyFileName").InitialDirectory = Path.GetDirectoryName(file);
+            Click("menuItem_Device_ExtractCurve_Curve2", ChooseFile(file), Answer(DialogResult.OK, messages));
             Assert.Equal(Enumerable.Repeat(LanguageResources.GetString("OperationSuccess"), 2), messages);
             Curve extracted = Document.CurrentSelection;
             Assert.Equal("Sent", extracted.NameLow);

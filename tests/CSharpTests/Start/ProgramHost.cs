@@ -25,6 +25,7 @@ namespace CSharpTests.Start
         private static readonly object sLock = new object();
         private static readonly ManualResetEvent sShown = new ManualResetEvent(false);
         private static readonly List<string> sSeenForms = new List<string>();
+        private static readonly List<Form> sForms = new List<Form>();
         private static Thread sThread;
         private static MainForm sMainForm;
 
@@ -65,6 +66,21 @@ namespace CSharpTests.Start
                     sThread.Name = "StudioToolsCCT";
                     sThread.SetApartmentState(ApartmentState.STA);
                     sThread.Start();
+                    // Before the domain goes, the forms the program showed are disposed, owned ones
+                    // first (mono leaves message boxes and dialogs to finalizers, which then lay out
+                    // owners already finalized), and its message loop ends, so no window is torn
+                    // down by a thread abort in mid-paint.
+                    AppDomain.CurrentDomain.DomainUnload += (s, e) =>
+                    {
+                        if (null != sMainForm && sMainForm.IsHandleCreated)
+                            sMainForm.BeginInvoke((Action)(() =>
+                            {
+                                for (int i = sForms.Count - 1; i >= 0; i--)
+                                    sForms[i].Dispose();
+                                Application.ExitThread();
+                            }));
+                        sThread.Join(TimeSpan.FromSeconds(20));
+                    };
                 }
             }
 
@@ -99,6 +115,10 @@ namespace CSharpTests.Start
                 if (!form.Visible || !form.TopLevel)
                 {
                     continue;
+                }
+                if (!sForms.Contains(form))
+                {
+                    sForms.Add(form);
                 }
                 string seen = string.Format("{0}: {1}", form.GetType().Name, form.Text);
                 lock (sSeenForms)
