@@ -7,6 +7,7 @@ namespace Studio.Tools.CCT.View.FormulaView
     using System.Windows.Forms;
     using Studio.Tools.CCT.Data;
     using Studio.Tools.CCT.Interface;
+    using Studio.Tools.CCT.View.GraphView;
     using UserCurveTool.Languages;
 
     /// <summary>
@@ -110,7 +111,7 @@ namespace Studio.Tools.CCT.View.FormulaView
             mFormula.CurveCharacteristicType = (eCurveCharacteristicType)Math.Max(0, mCharacteristicComboBox.SelectedIndex);
             if (!mFormula.Parse())
             {
-                MessageBox.Show(this, LanguageResources.GetString("InvalidFormula"), LanguageResources.GetString("Error"), MessageBoxButtons.OK, MessageBoxIcon.Error);
+                CurveGraphForm.ShowMessageBoxAsError(this, LanguageResources.GetString("InvalidFormula"));
                 return false;
             }
 
@@ -148,7 +149,7 @@ namespace Studio.Tools.CCT.View.FormulaView
             }
             catch (Exception ex)
             {
-                MessageBox.Show(this, string.Format("{0}\n{1}", LanguageResources.GetString("InvalidFormula"), ex.Message), LanguageResources.GetString("Error"), MessageBoxButtons.OK, MessageBoxIcon.Error);
+                CurveGraphForm.ShowMessageBoxAsError(this, string.Format("{0}\n{1}", LanguageResources.GetString("InvalidFormula"), ex.Message));
                 return;
             }
 
@@ -159,10 +160,10 @@ namespace Studio.Tools.CCT.View.FormulaView
                     Close();
                     break;
                 case -1:
-                    MessageBox.Show(this, LanguageResources.GetString("InvalidFormula"), LanguageResources.GetString("Error"), MessageBoxButtons.OK, MessageBoxIcon.Error);
+                    CurveGraphForm.ShowMessageBoxAsError(this, LanguageResources.GetString("InvalidFormula"));
                     break;
                 default:
-                    MessageBox.Show(this, LanguageResources.GetString("TemplateIsNotSelected"), LanguageResources.GetString("Information"), MessageBoxButtons.OK, MessageBoxIcon.Information);
+                    CurveGraphForm.ShowMessageBoxAsInfo(this, LanguageResources.GetString("TemplateIsNotSelected"));
                     break;
             }
         }
@@ -234,7 +235,7 @@ namespace Studio.Tools.CCT.View.FormulaView
 
             if (0 != mFormula.Save())
             {
-                MessageBox.Show(this, LanguageResources.GetString("SavingFailed"), LanguageResources.GetString("Error"), MessageBoxButtons.OK, MessageBoxIcon.Error);
+                CurveGraphForm.ShowMessageBoxAsError(this, LanguageResources.GetString("SavingFailed"));
                 return;
             }
             mFormula.Modified = false;
