@@ -129,10 +129,10 @@ Public MustInherit Class c32cs_records
                     date_array = CType(.Item(0), Integer())
                     time_array = CType(.Item(1), Integer())
                 End With
-                ' The date is built from day, month and year (a two-digit year from the byte). CStr
-                ' of a midnight Date prints only the date part. The fourth time element is zero-padded
+                ' The date is built from day, month and year (a two-digit year from the byte) and
+                ' printed day/month/year as Start_time prints it. The fourth time element is zero-padded
                 ' to three digits and then right-padded to six, so 7 prints as "007000".
-                Return CStr(DateSerial(date_array(2), date_array(1), date_array(0))) & _
+                Return DateSerial(date_array(2), date_array(1), date_array(0)).ToString("dd/MM/yyyy") & _
                         "," & time_array(0).ToString("D2") & ":" & time_array(1).ToString("D2") & _
                         ":" & time_array(2).ToString("D2") & "." & time_array(3).ToString("D3").PadRight(6, "0"c)
             End Get
