@@ -1743,9 +1743,9 @@ namespace Studio.Tools.CCT.Data
 
             // Slopes of the segments between neighbouring points.
             double[] slopes = new double[count];
-            // With two points or fewer every slope stays zero, so each resampled value copies a
-            // point's Y unchanged.
-            if (count > 2)
+            // With a single point every slope stays zero, so each resampled value copies its Y
+            // unchanged.
+            if (count > 1)
             {
                 for (int i = 0; i < count - 1; i++)
                     slopes[i] = (yValues[i + 1] - yValues[i]) / (xValues[i + 1] - xValues[i]);
@@ -1847,7 +1847,7 @@ namespace Studio.Tools.CCT.Data
 
             // Slopes of the segments between neighbouring points.
             double[] slopes = new double[count];
-            if (count > 2)
+            if (count > 1)
             {
                 for (int i = 0; i < count - 1; i++)
                     slopes[i] = (yValues[i + 1] - yValues[i]) / (xValues[i + 1] - xValues[i]);

@@ -4,6 +4,7 @@ using System.Drawing;
 using System.Drawing.Printing;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Windows.Forms;
 using CSharpTests.Start;
 using Studio.Tools.CCT.Data;
@@ -161,6 +162,45 @@ namespace CSharpTests.Curves
                 OnForm<CurveFormulaForm>(f => Press(f, "mCloseButton")));
             Assert.Equal(new[] { LanguageResources.GetString("InvalidFormula") }, messages);
             Assert.Single(Document.CurvesList);
+        }
+
+        [Fact]
+        public void Formula_DefiniteMinimumTimeFromTheEditor_FixesTRightOfItsQ()
+        {
+            Editor("menuItem_View_ShowFormulaEditor", f =>
+            {
+                Fill(f, "TMS*K/(Q^ALPHA-1)", "TMS", "1", "K", "0.14", "ALPHA", "0.02");
+                Field<ComboBox>(f, "mCharacteristicComboBox").SelectedIndex = (int)eCurveCharacteristicType.eOperate;
+                Field<ComboBox>(f, "mTemplateComboBox").SelectedItem = TemplateById("1.0");
+                Field<CheckBox>(f, "mDMTCheckBox").Checked = true;
+                Field<NumericUpDown>(f, "mDMTxUpDown").Value = 10;
+                Field<NumericUpDown>(f, "mDMTyUpDown").Value = 0.5m;
+                return Press(f, "mGenerateButton");
+            });
+            Curve curve = Document.CurrentSelection;
+            Assert.All(curve.Points.Where(p => p.X >= 10), p => Assert.Equal(0.5, p.Y));
+            Assert.Equal(0.14 / (Math.Pow(5, 0.02) - 1), curve.Points.Single(p => p.X == 5).Y, 9);
+        }
+
+        [Fact]
+        public void Formula_ConstantThatIsNoNumber_RefusedInItsRowAndTheEditorGoesOn()
+        {
+            string error = null;
+            Editor("menuItem_File_New_Formula", f =>
+            {
+                var grid = Field<DataGridView>(f, "mConstantsGrid");
+                grid.CurrentCell = grid.Rows[0].Cells[1];
+                grid.BeginEdit(true);
+                grid.EditingControl.Text = "abc";
+                Field<Button>(f, "mValidateButton").PerformClick();
+                Field<Button>(f, "mValidateButton").PerformClick();
+                error = grid.Rows[0].ErrorText;
+                grid.EditingControl.Text = "2";
+                Field<Button>(f, "mValidateButton").PerformClick();
+                error += "|" + grid.Rows[0].Cells[1].Value;
+                return Press(f, "mCloseButton");
+            });
+            Assert.Equal(LanguageResources.GetString("ValueIsNotANumber") + "|2", error);
         }
 
         [Fact]
@@ -324,6 +364,37 @@ namespace CSharpTests.Curves
             });
             Assert.Same(second, picked.CurrentSelection);
             Assert.Equal(5, picked.RowIndex);
+        }
+
+        [Fact]
+        public void CurveList_DoubleClickOnTheName_KeepsTheCheckAndRefreshesTheRow()
+        {
+            Curve curve = Generate("Clicked");
+            var list = Field<ListView>(Graph, "Curveslist");
+            Assembly forms = typeof(Control).Assembly;
+            FieldInfo buttons = forms.GetType("System.Windows.Forms.XplatUIX11").GetField("MouseState", BindingFlags.NonPublic | BindingFlags.Static);
+            var shown = Run(() =>
+            {
+                ListViewItem row = list.Items.Cast<ListViewItem>().Single(i => i.Tag == curve);
+                row.Selected = true;
+                Control items = Field<Control>(list, "item_control");
+                Rectangle name = row.GetBounds(ItemBoundsPortion.Label);
+                Point at = new Point(name.X + 10, name.Y + name.Height / 2);
+                // The pointer is over the name with its button down, as X reports it while the list
+                // handles the double-click.
+                Cursor.Position = list.PointToScreen(at);
+                buttons.SetValue(null, MouseButtons.Left);
+                try
+                {
+                    Call(items, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 2, at.X - items.Left, at.Y - items.Top, 0));
+                }
+                finally
+                {
+                    buttons.SetValue(null, MouseButtons.None);
+                }
+                return row;
+            });
+            Assert.True(Run(() => shown.Checked && Plotted(curve)));
         }
 
         [Fact]

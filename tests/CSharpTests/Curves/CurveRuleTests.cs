@@ -85,11 +85,17 @@ namespace CSharpTests.Curves
             {
                 Curve operate = NewCurve("1.0", 1, double.PositiveInfinity, 2, 4, 4, 2, 10, 1);
                 Curve reset = NewCurve("2.0", 0.1, 2, 0.5, 1, 0.8, 0.5);
-                Document.UpdateCurveShadowAndInterpolate(operate);
-                Document.UpdateCurveShadowAndInterpolate(reset);
-                return new[] { operate.ShadowCurve, reset.ShadowCurve };
+                Curve operateLine = NewCurve("1.0", 1, 10, 20, 1);
+                Curve resetLine = NewCurve("2.0", 0.1, 2, 0.8, 0.5);
+                var curves = new[] { operate, reset, operateLine, resetLine };
+                foreach (Curve curve in curves)
+                    Document.UpdateCurveShadowAndInterpolate(curve);
+                return curves.Select(c => c.ShadowCurve).ToArray();
             });
             Curve op = result[0], re = result[1];
+            // Two points give the line between them, not a step.
+            Assert.Equal(10 - 9 / 19d * 2, At(result[2], 3), 9);
+            Assert.Equal(2 - 1.5 / 0.7 * 0.2, At(result[3], 0.3), 9);
 
             Assert.True(op.IsInterpolated && re.IsInterpolated);
             Assert.Equal(40, op.Points.Count);

@@ -3,6 +3,7 @@ namespace Studio.Tools.CCT.View.FormulaView
     using System;
     using System.Collections.Generic;
     using System.Drawing;
+    using System.Globalization;
     using System.IO;
     using System.Windows.Forms;
     using Studio.Tools.CCT.Data;
@@ -78,18 +79,25 @@ namespace Studio.Tools.CCT.View.FormulaView
             mNameTextBox.Text = formula.Name;
             mExpressionTextBox.Text = formula.Expression;
             mCharacteristicComboBox.SelectedIndex = (int)formula.CurveCharacteristicType;
+            mDMTCheckBox.Checked = formula.DMTstate;
+            mDMTxUpDown.Value = (decimal)formula.DMTx;
+            mDMTyUpDown.Value = (decimal)formula.DMTy;
             FillConstants();
             UpdateTitle();
         }
 
         private void FillConstants()
         {
+            // A cell left in edit would be read by the rows' removal after it is gone.
+            mConstantsGrid.CancelEdit();
             mConstantsGrid.Rows.Clear();
             foreach (KeyValuePair<string, double> constant in mFormula.Constants)
             {
                 if (QConstantName != constant.Key)
                 {
-                    mConstantsGrid.Rows.Add(constant.Key, constant.Value);
+                    // As text, so that a typed value reaches CellValidating instead of failing to
+                    // parse as a double before it.
+                    mConstantsGrid.Rows.Add(constant.Key, constant.Value.ToString("R"));
                 }
             }
         }
@@ -106,9 +114,16 @@ namespace Studio.Tools.CCT.View.FormulaView
         /// </summary>
         private bool ReadFormula()
         {
+            if (!mConstantsGrid.EndEdit())
+            {
+                return false;
+            }
             mFormula.Name = mNameTextBox.Text;
             mFormula.Expression = mExpressionTextBox.Text;
             mFormula.CurveCharacteristicType = (eCurveCharacteristicType)Math.Max(0, mCharacteristicComboBox.SelectedIndex);
+            mFormula.DMTstate = mDMTCheckBox.Checked;
+            mFormula.DMTx = (double)mDMTxUpDown.Value;
+            mFormula.DMTy = (double)mDMTyUpDown.Value;
             if (!mFormula.Parse())
             {
                 CurveGraphForm.ShowMessageBoxAsError(this, LanguageResources.GetString("InvalidFormula"));
@@ -126,6 +141,20 @@ namespace Studio.Tools.CCT.View.FormulaView
             FillConstants();
             UpdateTitle();
             return true;
+        }
+
+        private void mConstantsGrid_CellValidating(object sender, DataGridViewCellValidatingEventArgs e)
+        {
+            double value;
+            if (1 == e.ColumnIndex && !double.TryParse(Convert.ToString(e.FormattedValue), NumberStyles.Float, CultureInfo.CurrentCulture, out value))
+            {
+                mConstantsGrid.Rows[e.RowIndex].ErrorText = LanguageResources.GetString("ValueIsNotANumber");
+                e.Cancel = true;
+            }
+            else
+            {
+                mConstantsGrid.Rows[e.RowIndex].ErrorText = string.Empty;
+            }
         }
 
         #region Buttons
@@ -258,6 +287,9 @@ namespace Studio.Tools.CCT.View.FormulaView
             mCharacteristicLabel.Text = rm.GetString("CurveCharacteristic");
             mTemplateLabel.Text = rm.GetString("Template");
             mCurveNameLabel.Text = rm.GetString("CurveName");
+            mDMTCheckBox.Text = rm.GetString("DefiniteMinimumTime");
+            mDMTxLabel.Text = rm.GetString("DMTx");
+            mDMTyLabel.Text = rm.GetString("DMTy");
             mConstantsGrid.Columns[0].HeaderText = rm.GetString("Constant");
             mConstantsGrid.Columns[1].HeaderText = rm.GetString("Value");
             mNewButton.Text = rm.GetString("&New");
@@ -296,6 +328,11 @@ namespace Studio.Tools.CCT.View.FormulaView
         private ComboBox mTemplateComboBox;
         private Label mCurveNameLabel;
         private TextBox mCurveNameTextBox;
+        private CheckBox mDMTCheckBox;
+        private Label mDMTxLabel;
+        private NumericUpDown mDMTxUpDown;
+        private Label mDMTyLabel;
+        private NumericUpDown mDMTyUpDown;
         private Button mNewButton;
         private Button mOpenButton;
         private Button mSaveButton;
@@ -326,6 +363,7 @@ namespace Studio.Tools.CCT.View.FormulaView
             mConstantsGrid.AllowUserToAddRows = false;
             mConstantsGrid.AllowUserToDeleteRows = false;
             mConstantsGrid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill;
+            mConstantsGrid.CellValidating += mConstantsGrid_CellValidating;
             mCharacteristicLabel = Place(this, new Label(), 10, 207, 150, 18);
             mCharacteristicComboBox = Place(this, new ComboBox(), 165, 204, 305, 21);
             mCharacteristicComboBox.DropDownStyle = ComboBoxStyle.DropDownList;
@@ -334,13 +372,20 @@ namespace Studio.Tools.CCT.View.FormulaView
             mTemplateComboBox.DropDownStyle = ComboBoxStyle.DropDownList;
             mCurveNameLabel = Place(this, new Label(), 10, 263, 150, 18);
             mCurveNameTextBox = Place(this, new TextBox(), 165, 260, 305, 20);
-            mNewButton = Place(this, new Button(), 10, 295, 85, 23);
-            mOpenButton = Place(this, new Button(), 100, 295, 85, 23);
-            mSaveButton = Place(this, new Button(), 190, 295, 85, 23);
-            mSaveAsButton = Place(this, new Button(), 280, 295, 85, 23);
-            mValidateButton = Place(this, new Button(), 10, 325, 85, 23);
-            mGenerateButton = Place(this, new Button(), 100, 325, 85, 23);
-            mCloseButton = Place(this, new Button(), 385, 325, 85, 23);
+            mDMTCheckBox = Place(this, new CheckBox(), 10, 288, 165, 20);
+            mDMTxLabel = Place(this, new Label(), 180, 291, 45, 18);
+            mDMTxUpDown = Place(this, new NumericUpDown(), 225, 288, 85, 20);
+            mDMTyLabel = Place(this, new Label(), 340, 291, 45, 18);
+            mDMTyUpDown = Place(this, new NumericUpDown(), 385, 288, 85, 20);
+            mDMTxUpDown.DecimalPlaces = mDMTyUpDown.DecimalPlaces = 3;
+            mDMTxUpDown.Maximum = mDMTyUpDown.Maximum = 10000;
+            mNewButton = Place(this, new Button(), 10, 323, 85, 23);
+            mOpenButton = Place(this, new Button(), 100, 323, 85, 23);
+            mSaveButton = Place(this, new Button(), 190, 323, 85, 23);
+            mSaveAsButton = Place(this, new Button(), 280, 323, 85, 23);
+            mValidateButton = Place(this, new Button(), 10, 353, 85, 23);
+            mGenerateButton = Place(this, new Button(), 100, 353, 85, 23);
+            mCloseButton = Place(this, new Button(), 385, 353, 85, 23);
             mNewButton.Click += mNewButton_Click;
             mOpenButton.Click += mOpenButton_Click;
             mSaveButton.Click += mSaveButton_Click;
@@ -351,7 +396,7 @@ namespace Studio.Tools.CCT.View.FormulaView
 
             AcceptButton = mGenerateButton;
             CancelButton = mCloseButton;
-            ClientSize = new Size(480, 358);
+            ClientSize = new Size(480, 386);
             Font = new Font("Tahoma", 8.25F, FontStyle.Regular, GraphicsUnit.Point, ((byte)(0)));
             FormBorderStyle = FormBorderStyle.FixedDialog;
             MaximizeBox = false;

@@ -32,6 +32,11 @@ namespace Studio.Tools.CCT.View.GraphView
         /// </summary>
         private Curve mSavedCurve;
         private FileOperations.eSaveMode mSaveMode;
+        /// <summary>
+        /// Set while Curveslist_ItemCheck refreshes the row or puts its check back, so those
+        /// changes pass.
+        /// </summary>
+        private bool mRefreshingCheckedRow;
 
         /// <summary>
         /// Listens to the document's curve list changes for the form's lifetime. Menus start
@@ -1508,8 +1513,8 @@ namespace Studio.Tools.CCT.View.GraphView
         /// <summary>
         /// A check change made while a mouse button is down over the selected row and more than 18
         /// pixels from the list's left edge is reverted. Only clicks near the checkbox toggle
-        /// plotting; other clicks refresh the info form instead. Changes made by code (a menu item
-        /// released over the row) pass.
+        /// plotting; other clicks refresh the info form and the row instead. Changes made by code (a
+        /// menu item released over the row, the row's refresh) pass.
         /// </summary>
         private void Curveslist_ItemCheck(object sender, ItemCheckEventArgs e)
         {
@@ -1517,11 +1522,18 @@ namespace Studio.Tools.CCT.View.GraphView
             if (Curveslist.SelectedItems.Count > 0)
             {
                 if (true == Curveslist.SelectedItems[0].GetBounds(ItemBoundsPortion.Entire).Contains(mousePosition)
-                    && 18 < mousePosition.X && MouseButtons.None != Control.MouseButtons)
+                    && 18 < mousePosition.X && MouseButtons.None != Control.MouseButtons && !mRefreshingCheckedRow)
                 {
                     e.NewValue = e.CurrentValue;
+                    mRefreshingCheckedRow = true;
                     CurveInfoForm.updateVisibilityAndStateViewCheckboxes();
                     CurveInfoForm.RaiseDataChanged(Curve, eDataModificationMode.eUpdateHeader);
+                    mRefreshingCheckedRow = false;
+                    // Mono's list sets the new check after this event whatever NewValue says, so the
+                    // old one is put back once it has.
+                    ListViewItem row = Curveslist.SelectedItems[0];
+                    bool check = CheckState.Checked == e.CurrentValue;
+                    BeginInvoke((Action)(() => { mRefreshingCheckedRow = true; row.Checked = check; mRefreshingCheckedRow = false; }));
                 }
             }
         }
@@ -2100,6 +2112,8 @@ namespace Studio.Tools.CCT.View.GraphView
                 var form = new CurveFormulaForm(mDocument);
                 form.ParentOpensFile = ParentOpensFormula;
                 form.ShowDialog(this);
+                // A form shown with ShowDialog is not disposed on close, hence the explicit Dispose.
+                form.Dispose();
             }
             catch (Exception)
             {

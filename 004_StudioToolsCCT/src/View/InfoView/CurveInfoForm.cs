@@ -2,6 +2,7 @@ namespace Studio.Tools.CCT.View.InfoView
 {
     using System;
     using System.Drawing;
+    using System.Globalization;
     using System.Windows.Forms;
     using Studio.Tools.CCT.Data;
     using Studio.Tools.CCT.Interface;
@@ -163,7 +164,7 @@ namespace Studio.Tools.CCT.View.InfoView
         {
             string text = Convert.ToString(e.FormattedValue);
             double value;
-            if (!mPointsGrid.ReadOnly && text.Length > 0 && !double.TryParse(text, out value))
+            if (!mPointsGrid.ReadOnly && text.Length > 0 && !double.TryParse(text, NumberStyles.Float, CultureInfo.CurrentCulture, out value))
             {
                 mPointsGrid.Rows[e.RowIndex].ErrorText = LanguageResources.GetString("ValueIsNotANumber");
                 e.Cancel = true;
@@ -187,8 +188,8 @@ namespace Studio.Tools.CCT.View.InfoView
             {
                 double x, y;
                 if (!row.IsNewRow
-                    && double.TryParse(Convert.ToString(row.Cells[0].Value), out x)
-                    && double.TryParse(Convert.ToString(row.Cells[1].Value), out y))
+                    && double.TryParse(Convert.ToString(row.Cells[0].Value), NumberStyles.Float, CultureInfo.CurrentCulture, out x)
+                    && double.TryParse(Convert.ToString(row.Cells[1].Value), NumberStyles.Float, CultureInfo.CurrentCulture, out y))
                 {
                     mCurve.Points.Add(new CurvePoint(x, y, mCurve.Points.Count));
                 }
