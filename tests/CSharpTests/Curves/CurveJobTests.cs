@@ -1,10 +1,12 @@
 using System;
 using System.Collections.Generic;
+using System.Diagnostics;
 using System.Drawing;
 using System.Drawing.Printing;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Text.RegularExpressions;
 using System.Windows.Forms;
 using CSharpTests.Start;
 using Studio.Tools.CCT.Data;
@@ -417,29 +419,44 @@ namespace CSharpTests.Curves
         }
 
         [Fact]
-        public void PageSetupPrintPreviewAndPrint_DialogsOpen_PreviewShowsTheGraphsPage()
+        public void PageSetupPrintPreviewAndPrint_AnyOrder_EachPreviewShowsThePageAndEachPrintSendsOneJob()
         {
             Assert.True(new PrinterSettings().IsValid, "The preview needs a printer queue (CUPS) on this machine.");
             Generate("Printed");
             Click("menuItem_File_PageSetup", OnDialog<PageSetupDialog>(d => Field<Button>(d, "button_cancel").PerformClick()));
             Click("menuItem_File_Print", OnDialog<PrintDialog>(d => Field<Button>(d, "cancel_button").PerformClick()));
 
-            Click("menuItem_File_PrintPreview");
-            var ink = Run(() =>
+            Func<int> ink = () =>
             {
-                var preview = Open<PrintPreviewDialog>();
-                Application.DoEvents();
-                var pages = Field<PreviewPageInfo[]>(preview.PrintPreviewControl, "page_infos");
-                var page = (Bitmap)pages.Single().Image;
-                int dark = 0;
-                for (int x = 0; x < page.Width; x += 4)
-                    for (int y = 0; y < page.Height; y += 4)
-                        if (page.GetPixel(x, y).GetBrightness() < 0.5)
-                            dark++;
-                preview.Close();
-                return dark;
-            });
-            Assert.True(ink > 100, "The preview page is blank.");
+                Click("menuItem_File_PrintPreview");
+                return Run(() =>
+                {
+                    var preview = Open<PrintPreviewDialog>();
+                    Application.DoEvents();
+                    var pages = Field<PreviewPageInfo[]>(preview.PrintPreviewControl, "page_infos");
+                    var page = (Bitmap)pages.Single().Image;
+                    int dark = 0;
+                    for (int x = 0; x < page.Width; x += 4)
+                        for (int y = 0; y < page.Height; y += 4)
+                            if (page.GetPixel(x, y).GetBrightness() < 0.5)
+                                dark++;
+                    preview.Close();
+                    return dark;
+                });
+            };
+            // The highest job id in the CUPS queues, printed or not.
+            Func<int> lastJob = () =>
+            {
+                var lpstat = Process.Start(new ProcessStartInfo("lpstat", "-W all -o") { UseShellExecute = false, RedirectStandardOutput = true });
+                string jobs = lpstat.StandardOutput.ReadToEnd();
+                lpstat.WaitForExit();
+                return Regex.Matches(jobs, @"^\S+-(\d+) ", RegexOptions.Multiline).Cast<Match>().Select(m => int.Parse(m.Groups[1].Value)).DefaultIfEmpty().Max();
+            };
+            Assert.True(ink() > 100, "The preview page is blank.");
+            int before = lastJob();
+            Click("menuItem_File_Print", OnDialog<PrintDialog>(d => Field<Button>(d, "accept_button").PerformClick()));
+            Assert.Equal(before + 1, lastJob());
+            Assert.True(ink() > 100, "The second preview page is blank.");
         }
 
         [Fact]

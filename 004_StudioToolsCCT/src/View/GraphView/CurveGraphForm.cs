@@ -852,11 +852,13 @@ namespace Studio.Tools.CCT.View.GraphView
 
         private void printPreviewToolStripMenuItem_Click(object sender, EventArgs e)
         {
+            zg1.PrintDocument.PrintController = new System.Drawing.Printing.StandardPrintController();
             zg1.DoPrintPreview();
         }
 
         private void printToolStripMenuItem_Click(object sender, EventArgs e)
         {
+            zg1.PrintDocument.PrintController = new System.Drawing.Printing.StandardPrintController();
             zg1.DoPrint();
         }
 

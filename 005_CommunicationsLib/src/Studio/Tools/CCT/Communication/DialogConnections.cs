@@ -2856,7 +2856,6 @@ namespace Studio.Tools.CCT.Communication
             // 
             // groupBox_Schemas
             // 
-            this.groupBox_Schemas.AutoSize = true;
             this.groupBox_Schemas.Controls.Add(this.tableLayoutPanel_GroupBoxSchemas);
             this.groupBox_Schemas.Dock = System.Windows.Forms.DockStyle.Fill;
             this.groupBox_Schemas.Location = new System.Drawing.Point(124, 73);
