@@ -116,6 +116,16 @@ namespace CSharpTests.Curves
             return true;
         }
 
+        /// <summary>
+        /// The IEC standard inverse formula on the operate template, in the editor's controls.
+        /// </summary>
+        private static void FillStandardInverse(CurveFormulaForm f)
+        {
+            Fill(f, "TMS*K/(Q^ALPHA-1)", "TMS", "1", "K", "0.14", "ALPHA", "0.02");
+            Field<ComboBox>(f, "mCharacteristicComboBox").SelectedIndex = (int)eCurveCharacteristicType.eOperate;
+            Field<ComboBox>(f, "mTemplateComboBox").SelectedItem = TemplateById("1.0");
+        }
+
         [Fact]
         public void NewInputTable_PointsTypedTemplatePicked_ProductViewInterpolatedAndDrawn()
         {
@@ -143,9 +153,7 @@ namespace CSharpTests.Curves
         {
             Editor("menuItem_View_ShowFormulaEditor", f =>
             {
-                Fill(f, "TMS*K/(Q^ALPHA-1)", "TMS", "1", "K", "0.14", "ALPHA", "0.02");
-                Field<ComboBox>(f, "mCharacteristicComboBox").SelectedIndex = (int)eCurveCharacteristicType.eOperate;
-                Field<ComboBox>(f, "mTemplateComboBox").SelectedItem = TemplateById("1.0");
+                FillStandardInverse(f);
                 Field<TextBox>(f, "mCurveNameTextBox").Text = "IEC SI";
                 return Press(f, "mGenerateButton");
             });
@@ -171,9 +179,7 @@ namespace CSharpTests.Curves
         {
             Editor("menuItem_View_ShowFormulaEditor", f =>
             {
-                Fill(f, "TMS*K/(Q^ALPHA-1)", "TMS", "1", "K", "0.14", "ALPHA", "0.02");
-                Field<ComboBox>(f, "mCharacteristicComboBox").SelectedIndex = (int)eCurveCharacteristicType.eOperate;
-                Field<ComboBox>(f, "mTemplateComboBox").SelectedItem = TemplateById("1.0");
+                FillStandardInverse(f);
                 Field<CheckBox>(f, "mDMTCheckBox").Checked = true;
                 Field<NumericUpDown>(f, "mDMTxUpDown").Value = 10;
                 Field<NumericUpDown>(f, "mDMTyUpDown").Value = 0.5m;
