@@ -105,7 +105,7 @@ Imports System.Text.RegularExpressions
         End If
 
         If (mLocal_format_str = "%u") Then
-            Returned = CType(The_value, Integer)
+            Returned = CType(The_value, UInteger)
 
         ElseIf (mLocal_format_str = "%lu") Then
             Returned = CType(The_value, ULong)
@@ -178,9 +178,12 @@ Imports System.Text.RegularExpressions
                 mFormat_string = ""
         End Select
 
-        Returned = Format_value(The_value)
-        ' Restores the caller's format string.
-        mFormat_string = Entry_Format_string
+        ' Restores the caller's format string, also when formatting throws.
+        Try
+            Returned = Format_value(The_value)
+        Finally
+            mFormat_string = Entry_Format_string
+        End Try
         Return Returned
     End Function
 
@@ -635,20 +638,20 @@ Imports System.Text.RegularExpressions
 
         ' Establish Deviation
         Temp_exp = Courier_data.Exponent
-        ' The number path always hands over a multiple of three. The strict test against the upper
-        ' bound admits deviations of 1 to 4 only (m, u, n, p or k, M, G, T). Anything larger falls
-        ' to exponent form, and deviation 0 gives a space.
+        ' The number path always hands over a multiple of three. Deviations of 1 to 6 take a prefix
+        ' (m, u, n, p, f, a or k, M, G, T, P, E). Anything larger falls to exponent form, and
+        ' deviation 0 gives a space.
         If (Temp_exp / 3 * 3) = Temp_exp Then
             Deviation = CInt(Temp_exp / 3)
             If (Deviation = 0) Then
                 Courier_data.Multiplier = " "c
                 Return True
             ElseIf (Deviation < 0) _
-                    And (-Deviation < mMult_neg_table.GetUpperBound(0)) Then
+                    And (-Deviation <= mMult_neg_table.Length) Then
                 Courier_data.Multiplier = mMult_neg_table(-Deviation - 1)
                 Return True
             ElseIf (Deviation > 0) _
-                    And (Deviation < mMult_pos_table.GetUpperBound(0)) Then
+                    And (Deviation <= mMult_pos_table.Length) Then
                 Courier_data.Multiplier = mMult_pos_table(Deviation - 1)
                 Return True
             End If

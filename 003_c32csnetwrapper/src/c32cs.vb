@@ -110,7 +110,7 @@ Public Class c32cs : Implements IDisposable
     ''' </summary>
     Private mNew_msg_evt As EventWaitHandle
     Private mRunning As Boolean
-    Private mRequests As New ArrayList
+    Private mRequests As ArrayList = ArrayList.Synchronized(New ArrayList)
     Private mConfiguring As Boolean
     Private mBusy As Boolean
     Private mCurrent_req As Object
@@ -238,23 +238,27 @@ Public Class c32cs : Implements IDisposable
                         ' The request stays at the head of the queue while it executes. This
                         ' lets Abort_request reach it through mCurrent_req and lets the error
                         ' path name it.
-                        mCurrent_req = mRequests(0)
+                        SyncLock mRequests.SyncRoot
+                            mCurrent_req = mRequests(0)
+                        End SyncLock
                         With CType(mCurrent_req, c32cs_net_wrapper.c32cs.Ic32cs_Request)
                             .Execute(mEngine)
                         End With
                         ' If reconfiguration began during Execute, the loop leaves without
                         ' removing or counting the request. The reconfiguring code clears the
-                        ' queue itself.
+                        ' queue itself. A reconfiguration that has already ended may have
+                        ' cleared it and let new requests in, so the request is removed by
+                        ' reference, not by position.
                         If mConfiguring Then Exit While
-                        mRequests.RemoveAt(0)
+                        mRequests.Remove(mCurrent_req)
                         mCurrent_req = Nothing
                         Process_statistics(0, 0, 1, 0)
                     Catch ex As Exception
-                        ' Guarded because a reconfiguration may already have emptied the
-                        ' queue.
-                        If mRequests.Count > 0 Then
-                            RaiseEvent Log_message(mName, "Req. Name: " & CType(mRequests(0), c32cs.Ic32cs_Request).Name & vbNewLine & "Raised Exception: " & ex.Message, True)
-                            mRequests.RemoveAt(0)
+                        ' Guarded because the queue may have been emptied before a request
+                        ' was taken from it.
+                        If mCurrent_req IsNot Nothing Then
+                            RaiseEvent Log_message(mName, "Req. Name: " & CType(mCurrent_req, c32cs.Ic32cs_Request).Name & vbNewLine & "Raised Exception: " & ex.Message, True)
+                            mRequests.Remove(mCurrent_req)
                             mCurrent_req = Nothing
                             Process_statistics(0, 0, 0, 1)
                         End If
@@ -276,14 +280,17 @@ Public Class c32cs : Implements IDisposable
         ' The handler is attached for this call only. The result is read from m_RespData,
         ' which is not reset between calls, so Execute must raise Response before it returns.
         AddHandler Request.Response, AddressOf Request_Handler_Response
-        With Request
-            .Execute(mEngine)
-        End With
-        RemoveHandler Request.Response, AddressOf Request_Handler_Response
+        Try
+            With Request
+                .Execute(mEngine)
+            End With
+        Finally
+            RemoveHandler Request.Response, AddressOf Request_Handler_Response
+            mBusy = False
+        End Try
         ' Handing back a clone means the caller's copy is independent of the object kept for
         ' the next call.
         AdditionalReturnData = CType(m_RespData.Clone, c32cs_data)
-        mBusy = False
         Return m_RespResult
     End Function
 
@@ -310,21 +317,24 @@ Public Class c32cs : Implements IDisposable
 
         If Not mTaskBased Then Throw New Exception("Method is only supported for task based instances...")
         ' While a request is executing, only that request is compared, and the queued ones are
-        ' not searched. Otherwise only the first queued match is removed.
-        If mCurrent_req IsNot Nothing Then
-            If CType(mCurrent_req, c32cs.Ic32cs_Request).Name = Request_name Then
-                CType(mCurrent_req, c32cs.Ic32cs_Request).Abort(mEngine)
-                Process_statistics(0, 1, 0, 0)
-            End If
-        Else
-            For icount = 0 To mRequests.Count - 1
-                If CType(mRequests.Item(icount), c32cs_net_wrapper.c32cs.Ic32cs_Request).Name = Request_name Then
-                    mRequests.RemoveAt(icount)
+        ' not searched. Otherwise only the first queued match is removed. The queue is held
+        ' meanwhile, so the worker neither takes nor removes a request during the search.
+        SyncLock mRequests.SyncRoot
+            If mCurrent_req IsNot Nothing Then
+                If CType(mCurrent_req, c32cs.Ic32cs_Request).Name = Request_name Then
+                    CType(mCurrent_req, c32cs.Ic32cs_Request).Abort(mEngine)
                     Process_statistics(0, 1, 0, 0)
-                    Exit Sub
                 End If
-            Next
-        End If
+            Else
+                For icount = 0 To mRequests.Count - 1
+                    If CType(mRequests.Item(icount), c32cs_net_wrapper.c32cs.Ic32cs_Request).Name = Request_name Then
+                        mRequests.RemoveAt(icount)
+                        Process_statistics(0, 1, 0, 0)
+                        Exit Sub
+                    End If
+                Next
+            End If
+        End SyncLock
 
     End Sub
 
@@ -378,10 +388,13 @@ Public Class c32cs : Implements IDisposable
     Private Sub Process_statistics(Optional ByVal Increment_queued As Long = 0, Optional ByVal Increment_aborted As Long = 0, _
                                    Optional ByVal Increment_processed As Long = 0, Optional ByVal Increment_failed As Long = 0)
 
-        mStats.Messages_queued += Increment_queued
-        mStats.Messages_aborted += Increment_aborted
-        mStats.Messages_processed += Increment_processed
-        mStats.Messages_failed += Increment_failed
+        ' The caller's thread and the worker both count, so each update holds the queue.
+        SyncLock mRequests.SyncRoot
+            mStats.Messages_queued += Increment_queued
+            mStats.Messages_aborted += Increment_aborted
+            mStats.Messages_processed += Increment_processed
+            mStats.Messages_failed += Increment_failed
+        End SyncLock
         RaiseEvent statistics(mName, mStats, mRequests)
 
     End Sub
@@ -391,7 +404,8 @@ Public Class c32cs : Implements IDisposable
         Dim vresp As Object
 
         ' Raising mConfiguring first makes the worker stop taking requests. Queued requests
-        ' are then discarded without being counted.
+        ' are then discarded without being counted. It is lowered again before a refusal is
+        ' thrown, so later requests still run.
         mConfiguring = True
         mRequests.Clear()
         mBusy_hold_off = Busy_hold_off
@@ -404,8 +418,8 @@ Public Class c32cs : Implements IDisposable
         ' The values are passed positionally in this order; the engine signature has the same
         ' order.
         vresp = CType(mEngine, C32CSLib.IC32v2).SetTransactionManagementValues(mBusy_hold_off, mBusy_count, mReset_resp_tm, mResponse_tm, mTry_count, mTx_delay_tm, mGlobal_tx_tm)
-        If vresp <> 0 Then Throw New Exception("C32CS Instance '" & mName & "' Failed to set transaction values...")
         mConfiguring = False
+        If vresp <> 0 Then Throw New Exception("C32CS Instance '" & mName & "' Failed to set transaction values...")
 
     End Sub
 
@@ -415,10 +429,14 @@ Public Class c32cs : Implements IDisposable
         mConfiguring = True
         mRequests.Clear()
         ' Comms are always reopened afterwards, because Configure is called with auto-open set
-        ' to True.
+        ' to True. If that fails, it throws with mConfiguring lowered again, so later requests
+        ' still run (and fail on the closed port).
         CType(mEngine, C32CSLib.IC32v2).CloseComms()
-        Configure_Ethernet(pRPC_Tunnelling_dll, pIP_Address, pBay_address, pDevice_address, True)
-        mConfiguring = False
+        Try
+            Configure_Ethernet(pRPC_Tunnelling_dll, pIP_Address, pBay_address, pDevice_address, True)
+        Finally
+            mConfiguring = False
+        End Try
 
     End Sub
 
@@ -427,8 +445,11 @@ Public Class c32cs : Implements IDisposable
         mConfiguring = True
         mRequests.Clear()
         CType(mEngine, C32CSLib.IC32v2).CloseComms()
-        Configure_Serial(pComm_port, pBaud_rate, pParity, pData_bits, pStop_bits, True)
-        mConfiguring = False
+        Try
+            Configure_Serial(pComm_port, pBaud_rate, pParity, pData_bits, pStop_bits, True)
+        Finally
+            mConfiguring = False
+        End Try
 
     End Sub
 
@@ -512,6 +533,7 @@ Public Class c32cs : Implements IDisposable
                 End If
                 CType(mEngine, C32CSLib.IC32v2).CloseComms()
                 mEngine = Nothing
+                mNew_msg_evt.Close()
             End If
         End If
         ' Marked as disposed even when called with disposing False, so later calls do nothing.

@@ -85,8 +85,7 @@ Public Class c32cs_Block_transfer_upload
     Public WriteOnly Property Save_data() As Boolean
         Set(ByVal value As Boolean)
             ' Does nothing before a successful completion. In Generic mode the save result
-            ' replaces mSuccess. File_name must not be empty here, because File.WriteAllBytes
-            ' throws on an empty path and this setter does not check for one.
+            ' replaces mSuccess, so an empty or unwritable File_name gives False.
             If mSuccess And mComplete Then
                 Select Case mMode
                     Case Transfer_mode.Generic
@@ -141,7 +140,7 @@ Public Class c32cs_Block_transfer_upload
         mFile = File
         mDomain = Domain
         mSub_domain = Sub_domain
-        mMode = Transfer_mode.Generic
+        mMode = Mode
         mModel_number = ""
         mVersion = 0
         mReference = ""
@@ -411,9 +410,13 @@ Public Class c32cs_Block_transfer_upload
             binary_output(bin_encoding.GetByteCount(binary_file) + str_index) = mFile_data(str_index)
         Next
 
-        ' Overwrites any existing file. IO errors propagate as exceptions and are not turned into
-        ' a False result.
-        System.IO.File.WriteAllBytes(mFile, binary_output)
+        ' Overwrites any existing file. A file that cannot be written gives False, which the
+        ' caller reports as a failed save.
+        Try
+            System.IO.File.WriteAllBytes(mFile, binary_output)
+        Catch ex As Exception
+            Return False
+        End Try
 
         Return True
 

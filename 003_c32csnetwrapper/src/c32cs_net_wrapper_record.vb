@@ -263,9 +263,9 @@ Public Class c32cs_upload_events
             ' Both ends are included, so start 0 and stop 9 read 10 events. If stop is below
             ' start, nothing is read, mSuccess stays True and an empty list is returned.
             For lEvent_num = lStart_index To lStop_index
-                ' The position is the event number itself and the total is stop minus start. Start
-                ' 5 and stop 9 report positions 5 to 9 against a total of 4.
-                ProgressData = New c32cs_progress_data("Uploading event records...", lEvent_num, lStop_index - lStart_index)
+                ' The position counts from the first event and the total is stop minus start. Start
+                ' 5 and stop 9 report positions 0 to 4 against a total of 4.
+                ProgressData = New c32cs_progress_data("Uploading event records...", lEvent_num - lStart_index, lStop_index - lStart_index)
                 RaiseEvent Progress(Me, ProgressData)
                 ' Writing the encoded number to CELL_REF_SELECT_EVT selects the event. The five
                 ' reads below depend on this write coming first.
@@ -478,7 +478,8 @@ Public Class c32cs_upload_fault_record
     ''' <param name="pEngine">C32 calculation engine object </param>
     Public Sub Execute(ByRef pEngine As C32CSLib.C32) Implements c32cs.Ic32cs_Request.Execute
         Dim eventData As c32cs_data = New c32cs_data ' to hold response and data
-        ' This stays 0 unless the selector write or a string read reports an error.
+        ' This stays 0 unless the selector write, the column read or a string read reports an
+        ' error.
         Dim error_status As Long
         Dim record_reader As c32cs_Get_column_cells
         ' CInt is needed because a Byte shifted by 8 is shifted by 0, since VB masks Byte shift
@@ -487,6 +488,8 @@ Public Class c32cs_upload_fault_record
         ' read, so the read returns that record.
         If (Write_cell_value(pEngine, mAddress, (CInt(mFault_col) << 8) + 1, mRecord_no, error_status)) Then
             record_reader = New c32cs_Get_column_cells("Get_Fault_Record", mAddress, mFault_col)
+            ' A failed column read fails the request with the read's own code.
+            AddHandler record_reader.Response, Sub(owner As Object, data As c32cs_data, result As Boolean) error_status = data.c32cs_response_code
             record_reader.Execute(pEngine)
             mCell_refs = record_reader.Cell_refs
             mCell_text = record_reader.Cell_text

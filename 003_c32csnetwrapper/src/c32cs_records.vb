@@ -129,10 +129,11 @@ Public MustInherit Class c32cs_records
                     date_array = CType(.Item(0), Integer())
                     time_array = CType(.Item(1), Integer())
                 End With
-                ' The date is built from day, month and year (a two-digit year from the byte) and
-                ' printed day/month/year as Start_time prints it. The fourth time element is zero-padded
-                ' to three digits and then right-padded to six, so 7 prints as "007000".
-                Return DateSerial(date_array(2), date_array(1), date_array(0)).ToString("dd/MM/yyyy") & _
+                ' The date is built from day, month and year (the byte counts years from 2000) and
+                ' printed day/month/year as Start_time prints it, whatever the machine's culture.
+                ' The fourth time element is zero-padded to three digits and then right-padded to
+                ' six, so 7 prints as "007000".
+                Return New Date(2000 + date_array(2), date_array(1), date_array(0)).ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture) & _
                         "," & time_array(0).ToString("D2") & ":" & time_array(1).ToString("D2") & _
                         ":" & time_array(2).ToString("D2") & "." & time_array(3).ToString("D3").PadRight(6, "0"c)
             End Get
@@ -165,15 +166,13 @@ Public MustInherit Class c32cs_records
                     date_array = CType(.Item(0), Integer())
                     time_array = CType(.Item(1), Integer())
                 End With
-                ' The trigger date and time are built as text in the current culture and parsed
-                ' back with CType in the same culture.
-                Dim return_date As Date = CType(DateSerial(date_array(2), date_array(1), date_array(0)) & _
-                        "," & time_array(0).ToString("D2") & ":" & time_array(1).ToString("D2") & _
-                        ":" & time_array(2).ToString("D2") & "." & time_array(3).ToString("D3").PadRight(6, "0"c), Date)
+                ' The trigger date and time are built from their parts, the year counted from 2000.
+                Dim return_date As New Date(2000 + date_array(2), date_array(1), date_array(0), _
+                        time_array(0), time_array(1), time_array(2), time_array(3))
                 Dim return_time As Date = return_date.AddMilliseconds(-total_time)
                 ' Only whole milliseconds survive. They are padded to six digits, so 45 ms prints
-                ' as "045000". The "/" in the format is the culture's date separator.
-                Return return_time.ToString("dd/MM/yyyy,HH:mm:ss") & "." & _
+                ' as "045000". The date prints day/month/year whatever the machine's culture.
+                Return return_time.ToString("dd/MM/yyyy,HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "." & _
                            return_time.Millisecond.ToString("D3").PadRight(6, "0"c)
             End Get
         End Property

@@ -720,14 +720,18 @@ Public Class c32cs_Settings_transfer_download
 
         Result.Error_number = c32cs_data.c32cs_data_ERROR.ERR_OK
 
-        ' Read in the file into the transfer packet
+        ' Read in the file into the transfer packet, dropping the cells of any earlier run
         Set_progress_text("Downloading settings...")
 
+        mCell_data.Cell_refs.Clear()
+        mCell_data.Cell_vals.Clear()
+        mCell_data.Cell_type.Clear()
         mSuccess = settings_load_from_file(mFile, Models, mCell_data)
 
         ' No model check is made when the file header names no model.
         If mValidate_model = True AndAlso Models.Count > 0 Then
             Dim Model_number() As Byte = {}
+            Dim Model_compared As Boolean = False
 
             ' Read the model number
             If mSuccess = True Then mSuccess = Read_cell_value(pEngine, mAddress, 6, Model_number)
@@ -739,6 +743,7 @@ Public Class c32cs_Settings_transfer_download
 
                 ' Cleared so that only a match with one of the file's models sets it again.
                 mSuccess = False
+                Model_compared = True
 
                 While Model_index < Models.Count
                     Dim Modified_device As String = CType(Models.Item(Model_index), String)
@@ -776,8 +781,9 @@ Public Class c32cs_Settings_transfer_download
 
             ' Ignore_all_errors continues without asking. Warn asks with a modal message box and
             ' continues on Yes, and Abort leaves the transfer stopped. The unsupported-model error
-            ' survives only if the transfer later fails.
-            If mSuccess = False Then
+            ' survives only if the transfer later fails. A file that failed to load or a model that
+            ' could not be read is no mismatch and stops the transfer in every mode.
+            If mSuccess = False AndAlso Model_compared Then
                 ' Set the result data object to an error
                 Result.Error_number = c32cs_data.c32cs_data_ERROR.ERR_UNSUPPORTED_MODEL
                 Result.Error_description = My.Resources.C32CS_ENG_MODEL_NOT_SUPPORTED_IN_BIN_FILE

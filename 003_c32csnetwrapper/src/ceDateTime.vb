@@ -22,7 +22,7 @@ Public Class ceDateTime
         nDate(4) = The_date.Minute And &H3F
         ' Bit 7 of the hour byte flags summer time.
         nDate(5) = CByte(The_date.Hour And &H1F) Or bSummer
-        nDate(6) = CByte(The_date.Day And &H1F) Or CByte(The_date.DayOfWeek And &HD0)
+        nDate(6) = CByte(The_date.Day And &H1F) Or CByte((The_date.DayOfWeek << 5) And &HE0)
         nDate(7) = CByte(The_date.Month And &HF)
         ' The year is stored as an offset from 2000, so 2024 becomes 24.
         nDate(8) = CByte((The_date.Year - 2000) And &HFF)
@@ -42,7 +42,7 @@ Public Class ceDateTime
         nDate(3) = CByte(mSeconds >> 8 And &HFF)
         nDate(4) = The_date.Minute And &H3F
         nDate(5) = CByte(The_date.Hour And &H1F)
-        nDate(6) = CByte(The_date.Day And &H1F) Or CByte(The_date.DayOfWeek And &HD0)
+        nDate(6) = CByte(The_date.Day And &H1F) Or CByte((The_date.DayOfWeek << 5) And &HE0)
         nDate(7) = CByte(The_date.Month And &HF)
         nDate(8) = CByte((The_date.Year - 2000) And &HFF)
         Return nDate

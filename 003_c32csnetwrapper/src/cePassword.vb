@@ -79,19 +79,20 @@ Public Class cePassword
         sPassword = sPassword.PadRight(8)
 
         buffer = System.Text.Encoding.UTF8.GetBytes(sPassword)
-        ' Packs the bytes little-endian, so "ab" padded gives 0x20206261.
-        Cleartext(0) = buffer(0) + buffer(1) * 256 + buffer(2) * 65536 + buffer(3) * 16777216
-        Cleartext(1) = buffer(4) + buffer(5) * 256 + buffer(6) * 65536 + buffer(7) * 16777216
+        ' Packs the bytes little-endian, so "ab" padded gives 0x20206261. The top byte is
+        ' multiplied as unsigned, so a byte of 0x80 or above does not overflow.
+        Cleartext(0) = buffer(0) + buffer(1) * 256 + buffer(2) * 65536 + buffer(3) * 16777216UI
+        Cleartext(1) = buffer(4) + buffer(5) * 256 + buffer(6) * 65536 + buffer(7) * 16777216UI
 
         'store the key in the unsigned integer array.
         Dim nKey As New String(RelayEncryptionKey)
         ' The key is padded to 16 bytes and split into four little-endian words the same way.
         nKey = nKey.PadRight(16)
         buffer = System.Text.Encoding.UTF8.GetBytes(nKey)
-        Key(0) = buffer(0) + buffer(1) * 256 + buffer(2) * 65536 + buffer(3) * 16777216
-        Key(1) = buffer(4) + buffer(5) * 256 + buffer(6) * 65536 + buffer(7) * 16777216
-        Key(2) = buffer(8) + buffer(9) * 256 + buffer(10) * 65536 + buffer(11) * 16777216
-        Key(3) = buffer(12) + buffer(13) * 256 + buffer(14) * 65536 + buffer(15) * 16777216
+        Key(0) = buffer(0) + buffer(1) * 256 + buffer(2) * 65536 + buffer(3) * 16777216UI
+        Key(1) = buffer(4) + buffer(5) * 256 + buffer(6) * 65536 + buffer(7) * 16777216UI
+        Key(2) = buffer(8) + buffer(9) * 256 + buffer(10) * 65536 + buffer(11) * 16777216UI
+        Key(3) = buffer(12) + buffer(13) * 256 + buffer(14) * 65536 + buffer(15) * 16777216UI
 
         'encrypt it 
         EncryptPassword(Cleartext, Key)

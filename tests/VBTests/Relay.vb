@@ -27,6 +27,15 @@ Public Module Relay
         mDirect = New c32cs("Direct", "COM2", 19200, Parity.Even, 8, StopBits.One, True, False)
     End Sub
 
+    ''' <summary>
+    ''' The task-based instance, for calls on c32cs itself.
+    ''' </summary>
+    Public ReadOnly Property Tasks() As c32cs
+        Get
+            Return mTasks
+        End Get
+    End Property
+
     Public Sub Close_relay()
         If mTasks IsNot Nothing Then mTasks.Dispose()
         If mDirect IsNot Nothing Then mDirect.Dispose()

@@ -158,4 +158,15 @@ Public Class RequestTests
         Assert.Equal("1.500e-15PU", formatter.Format_value(New ArrayList From {1.5E-15, "PU"}, 44))
     End Sub
 
+    <Fact>
+    Public Sub Courier_unsigned_integer_above_the_signed_maximum_is_formatted()
+        Assert.Equal("3000000000", New Courier_formatter("").Format_value(3000000000UI, 36))
+    End Sub
+
+    <Fact>
+    Public Sub Encrypted_password_takes_non_ASCII_characters()
+        Assert.Equal(New Byte() {&H6C, &H8, &H1D, &H6D, &H44, &HE9, &HC5, &HA6, &H4D, &H55},
+                     New cePassword().Encode_encrypted_password("Größe".ToCharArray(), "0123456789ABCDEF".ToCharArray()))
+    End Sub
+
 End Class

@@ -38,6 +38,22 @@ Public Class TransferTests
     End Sub
 
     <Fact>
+    Public Sub Block_transfer_upload_reports_a_file_it_does_not_save()
+        Dim ok As Boolean
+        Reset_relay()
+        Enter_password()
+
+        Dim data As c32cs_data = Execute(New c32cs_Block_transfer_upload("Upload", 1, mFile, 6, 2, c32cs_block_transfer.Transfer_mode.DNP3), ok)
+        Assert.False(ok)
+        Assert.Equal(c32cs_data.c32cs_data_ERROR.ERR_COULD_NOT_SAVE, data.Error_number)
+        Assert.Equal(0L, New FileInfo(mFile).Length)
+
+        data = Execute(New c32cs_Block_transfer_upload("Upload", 1, Path.Combine(mFile & "-missing", "curve.bin"), 6, 2, c32cs_block_transfer.Transfer_mode.Generic), ok)
+        Assert.False(ok)
+        Assert.Equal(c32cs_data.c32cs_data_ERROR.ERR_COULD_NOT_SAVE, data.Error_number)
+    End Sub
+
+    <Fact>
     Public Sub Settings_file_written_then_read_back_into_a_changed_relay()
         Dim ok As Boolean
         Reset_relay()
@@ -68,6 +84,21 @@ Public Class TransferTests
         Dim refused = CType(data.Data, ArrayList).Cast(Of c32cs_settings_transfer.Settings_report)().Where(Function(r) Not r.Positive_result)
         Assert.Equal(New String() {"[0009]", "[3001]", "[3002]", "[3003]"}, refused.Select(Function(r) r.Cell_reference).ToArray())
         Assert.All(refused, Sub(r) Assert.Equal(" - Failed with Courier reply 0x6", r.Text))
+    End Sub
+
+    <Fact>
+    Public Sub Settings_download_of_a_truncated_file_fails_even_when_ignoring_errors()
+        Dim ok As Boolean
+        Reset_relay()
+        Enter_password()
+        Queue(New c32cs_Settings_transfer_upload("Upload", 1, mFile, True, c32cs_settings_transfer.Settings_transfer_mode.Abort_for_model_number_mismatch), ok)
+        Dim bytes() As Byte = File.ReadAllBytes(mFile)
+        File.WriteAllBytes(mFile, bytes.Take(bytes.Length - 3).ToArray())
+
+        Dim data As c32cs_data = Execute(New c32cs_Settings_transfer_download("Download", 1, mFile, True, True, c32cs_settings_transfer.Settings_transfer_mode.Ignore_all_errors), ok)
+
+        Assert.False(ok)
+        Assert.Equal(c32cs_data.c32cs_data_ERROR.ERR_GENERAL, data.Error_number)
     End Sub
 
 End Class
