@@ -25,8 +25,9 @@ namespace Studio.Tools.CCT
                 //Save settings when application exits.
                 Studio.Tools.CCT.Properties.Settings.Default.Save();
             }
-            catch (Exception)
+            catch (Exception e)
             {
+                MessageBox.Show(e.Message);
             }
             
         }

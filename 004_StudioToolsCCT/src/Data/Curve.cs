@@ -1427,12 +1427,14 @@ namespace Studio.Tools.CCT.Data
         {
             // This opens the file with a lock that denies sharing; if the lock could not be made,
             // the file is read without one.
-            StreamReader reader = LockAndCreate_StreamReader();
-            if (reader == null)
-                return -1;
+            StreamReader reader = null;
 
             try
             {
+                reader = LockAndCreate_StreamReader();
+                if (reader == null)
+                    return -1;
+
                 if (ReadHeaderFromStream(reader) != 0)
                     return -10;
 
@@ -1452,6 +1454,12 @@ namespace Studio.Tools.CCT.Data
             catch (Exception)
             {
                 return -1;
+            }
+            finally
+            {
+                // A reader opened without the lock is closed; one on the lock keeps the file held.
+                if (reader != null && LockAsFile == null)
+                    reader.Close();
             }
 
             mSourceType = CurveSourceType.CsvFile;

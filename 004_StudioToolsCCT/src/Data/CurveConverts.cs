@@ -37,7 +37,9 @@ namespace Studio.Tools.CCT.Data
                     }
                     else
                     {
-                        ret = Convert.ToDouble(value);
+                        // Text is read without group separators, so a dot-decimal value is not
+                        // taken as thousands where the culture groups with a dot.
+                        ret = value is string ? double.Parse((string)value, NumberStyles.Float) : Convert.ToDouble(value);
                     }
                 }
                 catch

@@ -309,11 +309,14 @@ namespace Studio.Tools.CCT.Data
         /// <returns>True if there are any constant</returns>
         public bool Parse()
         {
-            // An empty expression leaves mIsValid as it was, so a formula that was valid once
-            // stays valid.
+            // An empty expression is not valid.
             if (String.IsNullOrEmpty(mExpression) == false)
             {
                 mIsValid = GetConstants(mExpression);
+            }
+            else
+            {
+                mIsValid = false;
             }
             return mIsValid;
         }

@@ -120,7 +120,10 @@ namespace Studio.Tools.CCT.Data
                 {
                     // XSD schema for the formula CCT files
                     XmlSchemaCollection myXmlSchemaCollection = new XmlSchemaCollection();
-                    myXmlSchemaCollection.Add(null, new XmlTextReader(SchemaFile));
+                    using (XmlTextReader schemaReader = new XmlTextReader(SchemaFile))
+                    {
+                        myXmlSchemaCollection.Add(null, schemaReader);
+                    }
                     mXmlValidatingReader.Schemas.Add(myXmlSchemaCollection);
 
                     switch (eSchema)
@@ -146,7 +149,7 @@ namespace Studio.Tools.CCT.Data
                 }
                 catch (XmlException)
                 {
-                    // Only XmlException is handled here; on success the reader is left open.
+                    // Only XmlException is handled here.
                     if (mXmlValidatingReader != null)
                     {
                         mXmlValidatingReader.Close();
@@ -154,6 +157,12 @@ namespace Studio.Tools.CCT.Data
                     ValidationResult = false;
                     return;
                 }
+            }
+
+            // The reader opened in the constructor is closed once the file has been validated.
+            if (mXmlValidatingReader != null)
+            {
+                mXmlValidatingReader.Close();
             }
         }
 

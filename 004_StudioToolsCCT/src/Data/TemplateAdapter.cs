@@ -94,9 +94,8 @@ namespace Studio.Tools.CCT.Data
         }
 
         /// <summary>
-        /// Stops at the first file that fails and returns its error. Templates already added from
-        /// earlier files stay in the list, but the state stays not-loaded, so a later call reads
-        /// those files again and adds them a second time.
+        /// Stops at the first file that fails and returns its error. The state stays not-loaded, so
+        /// a later call empties the list and reads every file again.
         /// </summary>
         public eErrors ReadTemplatesFromTemplateDirectory()
         {
@@ -104,6 +103,8 @@ namespace Studio.Tools.CCT.Data
             {
                 return eErrors.wrnAlreadyInitialized;
             }
+
+            mTemplates.Clear();
 
             string[] templatesFilePaths = null;
 
@@ -162,6 +163,7 @@ namespace Studio.Tools.CCT.Data
 
                     if (err < 0)
                     {
+                        ErrorMessage = string.Format("{0}: {1} [{2}].", LanguageResources.GetString("InternalError"), LanguageResources.GetString("ProblemDuringReadingXmlTemplateFile"), Path.GetFileName(curvePath));
                         return eErrors.errXmlToCollectionFailed;
                     }
                 }

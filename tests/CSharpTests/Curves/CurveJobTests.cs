@@ -13,6 +13,7 @@ using Studio.Tools.CCT.Data;
 using Studio.Tools.CCT.Data.FileOperations;
 using Studio.Tools.CCT.Data.Interface;
 using Studio.Tools.CCT.View;
+using Studio.Tools.CCT.View.Commands;
 using Studio.Tools.CCT.View.FormulaView;
 using Studio.Tools.CCT.View.InfoView;
 using UserCurveTool.Languages;
@@ -274,7 +275,10 @@ namespace CSharpTests.Curves
             var messages = new List<string>();
             Click("mContextMenu_InputTable", ChooseFile(badHeader), Answer(DialogResult.OK, messages));
             Click("mContextMenu_InputTable", ChooseFile(badCount), Answer(DialogResult.OK, messages));
-            Assert.Equal(new[] { string.Format(LanguageResources.GetString("ErrorDuringHeaderReading"), -10), LanguageResources.GetString("InvalidNumberOfPoints") }, messages);
+            // The file held by the open input table gives its message.
+            Click("mContextMenu_InputTable", ChooseFile(csv), Answer(DialogResult.OK, messages));
+            Assert.Equal(new[] { string.Format(LanguageResources.GetString("ErrorDuringHeaderReading"), -10), LanguageResources.GetString("InvalidNumberOfPoints"),
+                string.Format(LanguageResources.GetString("ErrorDuringOpeningFile"), csv) }, messages);
             Assert.Equal(3, Document.CurvesList.Count);
         }
 
@@ -297,10 +301,13 @@ namespace CSharpTests.Curves
             Click("menuItem_File_SaveAs_ProductView", ChooseFile(Path.Combine(mDir, "product.crv")));
             Click("menuItem_File_SaveAs_ProductView", ChooseFile(Path.Combine(mDir, "product.csv")));
             Click("menuItem_File_SaveAs_DccFile", ChooseFile(Path.Combine(mDir, "curve.dcc")));
+            // With All files chosen, a name typed without extension is saved as an input table.
+            Click("menuItem_File_SaveAs_InputTableView", OnDialog<FileDialog>(d => Field<ComboBox>(d, "fileTypeComboBox").SelectedIndex = 1), ChooseFile(Path.Combine(mDir, "plain")));
             // Close Curve lets go of the input table's file; the product view keeps its CSV until asked.
             CloseAll();
             curve.ShadowCurve.LockRelease();
 
+            Assert.Equal(File.ReadAllText(Path.Combine(mDir, "user.csv")), File.ReadAllText(Path.Combine(mDir, "plain.csv")));
             Curve user = load("user.csv");
             Assert.All(user.Points.Zip(curve.Points, (a, b) => a.X - b.X), d => Assert.Equal(0, d, 12));
             Assert.All(user.Points.Skip(1).Zip(curve.Points.Skip(1), (a, b) => a.Y / b.Y), r => Assert.Equal(1, r, 12));
@@ -532,7 +539,8 @@ namespace CSharpTests.Curves
             {
                 var validator = new FormulaValidatorObserver(file) { SchemaFile = schema };
                 validator.ValidateXml(file, XMLSchemaType.eSchema);
-                validator.XmlValidatingReader.Close();
+                // Validated, the file is let go.
+                File.Open(file, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Close();
                 return validator.ValidationResult;
             };
             Assert.True(validate(valid));
@@ -542,6 +550,18 @@ namespace CSharpTests.Curves
             Assert.Equal(LanguageResources.GetString("CurveDescription"), new GlobalizedDescriptionAttribute("CurveDescription").Description);
             Assert.Equal(LanguageResources.GetString("Device"), new GlobalizedCategoryAttribute("Device").Category);
             Assert.NotEqual("CurveDescription", LanguageResources.GetString("CurveDescription"));
+        }
+
+        [Fact]
+        public void PublicCalls_CommandEnablesAndShowsItsToolStripInvokers()
+        {
+            var item = new ToolStripMenuItem();
+            var command = new Command("Invokers");
+            command.InvokerAdd(item);
+            command.Enabled = false;
+            command.Visible = false;
+            Assert.False(item.Enabled);
+            Assert.False(item.Available);
         }
     }
 }

@@ -1,8 +1,10 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Text;
+using System.Threading;
 using System.Windows.Forms;
 using Studio.Tools.CCT.Data;
 using Studio.Tools.CCT.Data.FileOperations;
@@ -145,6 +147,36 @@ namespace CSharpTests.Curves
             Assert.Equal(new uint[] { 214748, 429497, 8589935 }, Enumerable.Range(0, 3).Select(i => BitConverter.ToUInt32(crv, data + 200 + 4 * i)));
             Assert.Equal(crv.Length - 2, data + 212);
             Assert.Equal(CRC16Support.GenerateCRC(crv.Skip(data).Take(212).ToArray()), BitConverter.ToUInt16(crv, crv.Length - 2));
+
+            // A product time of zero is past the format's maximum: asked about, then saved.
+            var messages = new List<string>();
+            curve.Points[2].Y = 0;
+            curve.FileName = "zero.csv";
+            curve.SaveStrategy = new SaveProductCSV_Strategy();
+            Assert.Equal(0, Run(() => curve.Save(), Answer(DialogResult.OK, messages)));
+            curve.LockRelease();
+            Assert.Single(messages);
+
+            // A folder that is gone gives the writers' error code.
+            curve.FileDir = Path.Combine(mDir, "gone");
+            Assert.Equal(-2, new SaveDccFile_Strategy().SaveCurve(curve));
+            Assert.Equal(-2, new SaveUserCSV_Strategy().SaveCurve(curve));
+        }
+
+        [Fact]
+        public void Constants_DotDecimalReadAsSuchWhereTheCultureGroupsWithADot()
+        {
+            CultureInfo culture = Thread.CurrentThread.CurrentCulture;
+            Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+            try
+            {
+                Assert.Equal(0.5, CurveConverts.ToDouble("0,5"));
+                Assert.Equal(0.14, CurveConverts.ToDouble("0.14"));
+            }
+            finally
+            {
+                Thread.CurrentThread.CurrentCulture = culture;
+            }
         }
 
         [Fact]

@@ -205,14 +205,14 @@ namespace Studio.Tools.CCT.Data.FileOperations
                 return -1;
             }
 
-            // Created before the try block, so an exception from opening the file escapes this
-            // method instead of returning -2.
-            SW = new StreamWriter(StrFullPath);
+            SW = null;
             List<CurvePoint> cvList = null;
             CvName = cv.NameLowHighFormated;
 
             try
             {
+                // Opened inside the try block, so a file that cannot be opened returns -2.
+                SW = new StreamWriter(StrFullPath);
                 if (writeHeader() != 0)
                 {
                     return -2;
@@ -253,7 +253,10 @@ namespace Studio.Tools.CCT.Data.FileOperations
             }
             finally
             {
-                SW.Close();
+                if (SW != null)
+                {
+                    SW.Close();
+                }
             }
 
             return 0;

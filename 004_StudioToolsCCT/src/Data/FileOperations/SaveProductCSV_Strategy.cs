@@ -36,10 +36,10 @@ namespace Studio.Tools.CCT.Data.FileOperations
             try
             {
                 // Negative Y, or Y too large for uint, overflows. If Y*1000 rounds to 0, the
-                // result is a DivideByZeroException, which is not caught here.
+                // division by zero is reported the same way, its result being past the maximum.
                 yValue = (maxInt) / Convert.ToUInt32(doubleConverted);
             }
-            catch (OverflowException)
+            catch (ArithmeticException)
             {
                 DialogResult errInvalidValueMessage = DialogResult.None;
 

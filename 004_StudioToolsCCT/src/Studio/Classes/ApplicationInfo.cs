@@ -71,7 +71,7 @@ namespace Studio.Classes
         // The Version constructor accepts only two to four numeric parts. A product version such
         // as "1.2-beta" throws FormatException here.
         Version version = new Version(Application.ProductVersion);
-        return string.Format("{0}.{1}.{2}", version.Major, version.Minor, version.MajorRevision);
+        return string.Format("{0}.{1}.{2}", version.Major, version.Minor, version.Build);
       }
     }
 

@@ -30,7 +30,7 @@ namespace Studio.Tools.CCT.View.Abstract
         return;
       }
 
-      DataChanged(this, new DataModificationArgs(element, eDataModificationMode.eUpdateHeader));
+      DataChanged(this, new DataModificationArgs(element, mode));
     }
 
     private void DataChanged_handler(object sender, DataModificationArgs e)

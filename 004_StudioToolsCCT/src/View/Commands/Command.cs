@@ -94,9 +94,17 @@ namespace Studio.Tools.CCT.View.Commands
       ReadOnlyCollection<Component> invokersCopy
         = new ReadOnlyCollection<Component>(mInvokers);
 
-      foreach (Control invoker in invokersCopy)
+      // Tool strip items are components, not controls, so each kind is set on its own.
+      foreach (Component invoker in invokersCopy)
       {
-        invoker.Visible = value;
+        if (invoker is Control)
+        {
+          ((Control)invoker).Visible = value;
+        }
+        else
+        {
+          ((ToolStripItem)invoker).Visible = value;
+        }
       }
     }
 
@@ -111,9 +119,16 @@ namespace Studio.Tools.CCT.View.Commands
       ReadOnlyCollection<Component> invokersCopy
         = new ReadOnlyCollection<Component>(mInvokers);
 
-      foreach (Control invoker in invokersCopy)
+      foreach (Component invoker in invokersCopy)
       {
-        invoker.Enabled = value;
+        if (invoker is Control)
+        {
+          ((Control)invoker).Enabled = value;
+        }
+        else
+        {
+          ((ToolStripItem)invoker).Enabled = value;
+        }
       }
     }
 
@@ -171,6 +186,11 @@ namespace Studio.Tools.CCT.View.Commands
     /// <param name="control">Invoker to remove</param>
     public void InvokerRemove(ToolStripItem control)
     {
+      // A split button was subscribed through its button part.
+      if (control.GetType().Equals(typeof(ToolStripSplitButton)))
+      {
+        (control as ToolStripSplitButton).ButtonClick -= new EventHandler(OnInvokerClick);
+      }
       control.Click -= new EventHandler(OnInvokerClick);
       mInvokers.Remove(control);
     }

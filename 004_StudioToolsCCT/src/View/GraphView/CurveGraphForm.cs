@@ -419,18 +419,18 @@ namespace Studio.Tools.CCT.View.GraphView
                 return;
             }
 
-            // A name typed without an extension gets one based on the filter index plus one; any
-            // index not listed falls back to ".csv". That extension then decides the writer in
+            // A name typed without an extension (the all-files filter adds none) gets the one of
+            // the save mode; user curves get ".csv". That extension then decides the writer in
             // SetSaveStrategyAndCallSave.
             string ext = Path.GetExtension(curve.FileName);
             if (string.IsNullOrEmpty(ext))
             {
-                switch (saveCurveDialog1.FilterIndex+1)
+                switch (mSaveMode)
                 {
-                    case 1:
+                    case FileOperations.eSaveMode.eAsProductCurve:
                         curve.FileName = curve.FileName + ".crv";
                         break;
-                    case 3:
+                    case FileOperations.eSaveMode.eAsDccFile:
                         curve.FileName = curve.FileName + ".dcc";
                         break;
                     default:

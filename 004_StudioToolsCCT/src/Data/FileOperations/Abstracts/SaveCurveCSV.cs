@@ -106,9 +106,17 @@ namespace Studio.Tools.CCT.Data.FileOperations.Abstracts
                 return -2;
             }
 
-            // The existing file is overwritten. The null check below can never succeed, since the
-            // constructor either returns an instance or throws.
-            Sw = new StreamWriter(filePath);
+            // The existing file is overwritten; a file that cannot be opened gives -3. The null
+            // check below can never succeed, since the constructor either returns an instance or
+            // throws.
+            try
+            {
+                Sw = new StreamWriter(filePath);
+            }
+            catch (Exception)
+            {
+                return -3;
+            }
             Sw.NewLine = NEW_LINE;
             if (Sw == null)
             {
@@ -238,12 +246,13 @@ namespace Studio.Tools.CCT.Data.FileOperations.Abstracts
 
             Cv = cv;
 
-            // The lock is released before writing and recreated only after a full success; every
-            // failure path returns without recreating it.
+            // The lock is released before writing and recreated afterwards, whether the save
+            // succeeded or not.
             Cv.LockRelease();
 
             if (OpenStream() != 0)
             {
+                Cv.LockCreate();
                 return -2;
             }
 
@@ -275,11 +284,11 @@ namespace Studio.Tools.CCT.Data.FileOperations.Abstracts
             finally
             {
                 CloseStream();
+                Cv.LockCreate();
                 // The flag is reset so the next save starts uncancelled.
                 mOperationCancelled = false;
             }
 
-            Cv.LockCreate();
             return 0;
         }
     }
