@@ -342,11 +342,15 @@ namespace Studio.Tools.CCT.Communication
         }
 
         /// <summary>
-        /// Disposes the instance when the count drops to zero or below; each Create must be matched
-        /// by exactly one Release.
+        /// Disposes the instance when the count drops to zero; a Release without a Create before
+        /// it does nothing.
         /// </summary>
         private void ReleaseC32CSInstance()
         {
+            if (m_SharedCount <= 0)
+            {
+                return;
+            }
             m_SharedCount--;
             if (m_SharedCount <= 0)
             {
@@ -423,9 +427,12 @@ namespace Studio.Tools.CCT.Communication
                         frmTransferAdvert.ShowDialog();
                     }
                     eResult = frmTransferAdvert.TransferResult;
+                    frmTransferAdvert.Dispose();
                 }
                 catch (Exception ex)
                 { 
+                    MessageBox.Show(ex.Message
+                                    , LanguageResources.GetString("Error"), MessageBoxButtons.OK, MessageBoxIcon.Error);
                     eResult = eResponseCode.EUSERABORT;
                 }
             }

@@ -334,8 +334,8 @@ namespace Studio.Tools.CCT.Communication
 
         /// <summary>
         /// Does nothing if already open. On failed initialise it maps the Courier code to a result
-        /// tag and releases the instance. Exceptions are swallowed, so the result tag may still
-        /// show Ok while the connection stays closed.
+        /// tag and releases the instance; an exception gives InitializationFailed and releases it
+        /// too.
         /// </summary>
         protected void OpenConnection()
         {
@@ -381,7 +381,10 @@ namespace Studio.Tools.CCT.Communication
                 }
             }
             catch (Exception)
-            {   }
+            {
+                TransferResult = OperationResultTag.InitializationFailed;
+                CloseConnection();
+            }
             if (bInitOK)
             {
                 IsConnectionOpened = true;   

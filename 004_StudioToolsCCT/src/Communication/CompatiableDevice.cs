@@ -15,7 +15,13 @@ namespace Studio.Tools.CCT.Communication
         /// EventWaitHandle to wait for the relay Courier request/response
         /// completed successfully or not.
         /// </summary>
-        private static EventWaitHandle mWait = new EventWaitHandle(false, EventResetMode.AutoReset);
+        private EventWaitHandle mWait = new EventWaitHandle(false, EventResetMode.AutoReset);
+
+        /// <summary>
+        /// Milliseconds to wait for the response, longer than the engine takes to give up on a
+        /// device that does not answer.
+        /// </summary>
+        private const int RESPONSE_TIMEOUT = 120000;
 
         private cCourierInstance mCourierInstance;
         /// <summary>
@@ -62,7 +68,7 @@ namespace Studio.Tools.CCT.Communication
             }
         }
 
-        protected static EventWaitHandle Wait
+        protected EventWaitHandle Wait
         {
             get { return mWait; }
         }
@@ -102,9 +108,12 @@ namespace Studio.Tools.CCT.Communication
                 return;
             }
 
-            // Waits with no timeout for Courier_OperationCallBack to call Set; if the callback
-            // never arrives, this blocks forever.
-            Wait.WaitOne();
+            // Waits for Courier_OperationCallBack to call Set; if the callback never arrives, the
+            // device stays marked incompatible.
+            if (!Wait.WaitOne(RESPONSE_TIMEOUT))
+            {
+                return;
+            }
             if (!string.IsNullOrEmpty(Err))
             {
                 throw new Exception(Err);

@@ -313,6 +313,7 @@ namespace Studio.Tools.CCT.Communication
             switch (err)
             {
                 case 1:
+                    RestoreCurrentCurveParams();
                     break;
                 case 0:
                     err = SendCurveToRelay();
@@ -332,6 +333,7 @@ namespace Studio.Tools.CCT.Communication
                     RestoreCurrentCurveParams();
                     break;
                 default:
+                    RestoreCurrentCurveParams();
                     MessageBox.Show(this,
                         LanguageResources.GetString("SavingFailed"),
                         LanguageResources.GetString("Error"),
@@ -589,6 +591,7 @@ namespace Studio.Tools.CCT.Communication
         {
             if (!ReadOnlineRecord(VERSION_RECORD_ADDRESS))
             {
+                UpdateOnlineRecordValueOnForm(VersionRowIndex, String.Empty);
                 return false;
             }
 
@@ -668,6 +671,7 @@ namespace Studio.Tools.CCT.Communication
         {
             if (!ReadOnlineRecord(REFERENCE_RECORD_ADDRESS))
             {
+                UpdateOnlineRecordValueOnForm(ReferenceRowIndex, String.Empty);
                 return false;
             }
 

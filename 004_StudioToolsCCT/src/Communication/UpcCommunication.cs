@@ -111,6 +111,9 @@ namespace Studio.Tools.CCT.Communication
 
         private void ReadBF06Cell()
         {
+            // BF06 is read at its own address, and a failed read leaves no earlier value to parse.
+            mBF06CellValue = 0;
+            this.ReadValue_ResetToDefault();
             this.ReadCellValue(0xBF06);
             try
             {
@@ -371,6 +374,7 @@ namespace Studio.Tools.CCT.Communication
             }
             catch (Exception)
             {
+                OperationResult = eResponseCode.EUSERABORT;
             }
             return OperationResult;
         }

@@ -78,6 +78,21 @@ namespace CSharpTests.Device
         }
 
         /// <summary>
+        /// A curve generated from 2/Q on the template of this version, selected.
+        /// </summary>
+        private static Curve NewCurve(string name, string template)
+        {
+            return Run(() =>
+            {
+                Formula formula = Document.NewFormula();
+                formula.Expression = "2/Q";
+                formula.Parse();
+                Document.GenerateCurve(formula, Document.TemplateAdapter.Templates.Single(t => t.Id == template), name);
+                return Document.CurrentSelection;
+            });
+        }
+
+        /// <summary>
         /// Step: the next password prompt gets the answer typed and OK pressed (null: Cancel).
         /// </summary>
         private static Func<bool> Password(string answer, List<string> warnings)
@@ -132,14 +147,7 @@ namespace CSharpTests.Device
         [Fact]
         public void SendCurveThenExtractIt_SlotHoldsTheCurve_ExtractedBackToTheSamePoints()
         {
-            Curve sent = Run(() =>
-            {
-                Formula formula = Document.NewFormula();
-                formula.Expression = "2/Q";
-                formula.Parse();
-                Document.GenerateCurve(formula, Document.TemplateAdapter.Templates.Single(t => t.Id == "1.0"), "Sent");
-                return Document.CurrentSelection;
-            });
+            Curve sent = NewCurve("Sent", "1.0");
             var seen = new List<string>();
             var messages = new List<string>();
             Click("menuItem_Device_SendCurve", GetCurveRef(3), Press("buttonClose", seen));
@@ -163,6 +171,29 @@ namespace CSharpTests.Device
                 Assert.Equal(sent.ShadowCurve.Points[i].X, extracted.Points[i].X, 6);
                 Assert.Equal(1, extracted.Points[i].Y / sent.ShadowCurve.Points[i].Y, 4);
             }
+        }
+
+        /// <summary>
+        /// Get Curve Ref on a slot the relay does not hold, after one it does: the version read
+        /// fails with its message and the online version is cleared, so Send stays disabled.
+        /// </summary>
+        [Fact]
+        public void GetCurveRef_SlotTheRelayLacks_ClearsOnlineVersion_SendStaysDisabled()
+        {
+            UseRelay("relay-password.txt");
+            NewCurve("Sent", "1.0");
+            var seen = new List<string>();
+            var messages = new List<string>();
+            Func<bool> note = OnForm<SendCurveForm>(f =>
+            {
+                seen.Add(string.Format("{0} {1}", Field<Button>(f, "buttonSend").Enabled, Field<DataGridView>(f, "dataGridViewRecordsPresenter")[1, 1].Value));
+                return true;
+            });
+            Click("menuItem_Device_SendCurve", GetCurveRef(1), Password("ABCD", new List<string>()), note, GetCurveRef(2),
+                Answer(DialogResult.OK, messages), Answer(DialogResult.OK, messages), note,
+                OnForm<SendCurveForm>(f => { Later(() => Field<Button>(f, "buttonClose").PerformClick()); return true; }));
+            Assert.Equal(new[] { "True 1.0", "False " }, seen);
+            Assert.Equal(LanguageResources.GetString("ErrorDuringReadingVersionRecord"), messages[0]);
         }
 
         /// <summary>
@@ -193,6 +224,39 @@ namespace CSharpTests.Device
             Assert.Equal(OperationResultTag.NoDeviceConnection, Open());
             Configure(1);
             Assert.Equal(OperationResultTag.Ok, Open());
+        }
+
+        /// <summary>
+        /// Writing the slot's reference through the presenter is reported Ok.
+        /// </summary>
+        [Fact]
+        public void ChangeReferenceRecord_RelayAcceptsIt_ReportsOk()
+        {
+            Assert.Equal(OperationResultTag.Ok, Run(() =>
+            {
+                var presenter = CommunicationPresenter.Instance(Graph);
+                presenter.Curve = Document.NewCurve();
+                presenter.CommSettings = ConnectionManager.GetPreferedConnectionParams();
+                presenter.Execute(ExecuteCommandTag.OpenConnection);
+                presenter.SendValue = "Written         ";
+                presenter.Execute(ExecuteCommandTag.ChangeReferenceRecord);
+                OperationResultTag result = presenter.TransferResult;
+                presenter.Dispose();
+                return result;
+            }));
+        }
+
+        /// <summary>
+        /// An operation whose connection settings are missing does not initialise, and releasing
+        /// it then throws nothing.
+        /// </summary>
+        [Fact]
+        public void OperationWithoutSettings_DoesNotInitialise_ReleasesWithoutError()
+        {
+            using (var operation = new UpcCommunication(null, CommunicationsLib.cCommsOperation.PRODUCT_TYPE.COURIER))
+            {
+                Assert.False(operation.Initialise());
+            }
         }
 
         /// <summary>
