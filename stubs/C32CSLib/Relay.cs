@@ -56,7 +56,7 @@ namespace C32CSLib
     {
         // C32CS result codes: a Courier reply n is reported as n * 256 + 17.
         public const int OK = 0, COMM_ERROR = 8, WRONG_PARAMETERS = 10, NO_STRINGS = 14,
-            NO_DATA = 529, NO_VERIFY = 1041, NO_SETTING = 1297, NEED_PASSWORD = 1553, INVALID_CMD = 2321;
+            NO_DATA = 529, NO_VERIFY = 1041, NO_SETTING = 1297, NEED_PASSWORD = 1553, INVALID_CMD = 2321, PASSWORD_BLOCKED = 2833;
 
         const int CELL_PASSWORD = 0x0002, CELL_PLANT_REF = 0x0005, CELL_SELECT_EVT = 0x0101,
             CELL_CLOCK = 0x0801, CELL_DR_COLUMN = 0xBF02, CELL_BLOCK_COLUMN = 0xBF06;
@@ -68,6 +68,7 @@ namespace C32CSLib
         public byte Address = 1;
         public string Serial = "";
         public string Password = "AAAA";
+        public bool Blocked;
         public byte Status;
         public int Frequency = 50;
         public readonly SortedDictionary<int, Cell> Cells = new SortedDictionary<int, Cell>();
@@ -147,6 +148,7 @@ namespace C32CSLib
                 case "address": Address = byte.Parse(val); break;
                 case "serial": Serial = val; break;
                 case "password": Password = val; break;
+                case "blocked": Blocked = val == "yes"; break;
                 case "status": Status = Convert.ToByte(val, 16); break;
                 case "frequency": Frequency = int.Parse(val); break;
                 default: throw new FormatException("unknown key " + key);
@@ -384,6 +386,7 @@ namespace C32CSLib
             if (value == null || value.Length < 2 || value.Length < value[1] + 2) return WRONG_PARAMETERS;
             if (cellRef == CELL_PASSWORD)
             {
+                if (Blocked) return PASSWORD_BLOCKED;
                 bool ok = value[0] == 0x1C && Encoding.ASCII.GetString(value, 2, value[1]) == Password;
                 passwordEntered |= ok;
                 return ok ? OK : NO_VERIFY;

@@ -314,6 +314,9 @@ namespace CCTCommunicationsLib
                     warning = LanguageResources.GetString("TheNumberOfAllowablePasswordAttemptsHasBeenReached") + Environment.NewLine +
                         LanguageResources.GetString("EntryOfPasswordsIsBlockedForThisUser");
                     break;
+                case AuthenticationMode.InvalidUsername:
+                    warning = LanguageResources.GetString("ThePasswordOrUsernameYouHaveEnteredIsNotValid");
+                    break;
             }
 
             return warning;
@@ -603,10 +606,8 @@ namespace CCTCommunicationsLib
                     request.Response += new c32cs.Ic32cs_Request.ResponseEventHandler(ReadColumnRefHandler);
                     Object req = request;
                     instance.C32CSInstance.Add_request(ref req);
-                    // The waiter is released here before the block time has been read. The chained
-                    // reads release the handle again later, so the shared auto-reset handle can be
-                    // left signalled for the next wait.
-                    SemaphoreRelease();
+                    // No release happens here. The waiter stays blocked until
+                    // BlockedTimeRemainingHandler, or a failed read in the chain, ends it.
                     return;
                 }
                 else if (data.c32cs_response_code == 1041 && IsCyberSecurityExist)
@@ -616,7 +617,8 @@ namespace CCTCommunicationsLib
                     Object req = request;
                     instance.C32CSInstance.Add_request(ref req);
                     // No release happens here. The waiter stays blocked until
-                    // AttemptsRemainingHandler or BlockedTimeRemainingHandler finishes the chain.
+                    // AttemptsRemainingHandler, BlockedTimeRemainingHandler, or a failed read in
+                    // the chain, ends it.
                     return;
                 }
                 // Invalid
@@ -819,8 +821,7 @@ namespace CCTCommunicationsLib
                     // picked by OR-ing in a row offset, for example 0x11 for attempts and 0x12 for
                     // block minutes. With a reference of 0x2500 these give 0x2511 and 0x2512.
                     Int32 colRefResult = DecodeColumnRefMenu(response);
-                    // A failed or undecodable reference read releases nothing, so the caller is
-                    // still waiting at this point.
+                    // A failed or undecodable reference read ends the exchange below.
                     if (colRefResult != -1)
                     {
                         if (response.Name == "Read Attempts Remaining")
@@ -829,6 +830,7 @@ namespace CCTCommunicationsLib
                             request.Response += new c32cs.Ic32cs_Request.ResponseEventHandler(AttemptsRemainingHandler);
                             Object req = request;
                             instance.C32CSInstance.Add_request(ref req);
+                            return;
                         }
                         else if (response.Name == "Read Block Time Remaining")
                         {
@@ -836,10 +838,13 @@ namespace CCTCommunicationsLib
                             request.Response += new c32cs.Ic32cs_Request.ResponseEventHandler(BlockedTimeRemainingHandler);
                             Object req = request;
                             instance.C32CSInstance.Add_request(ref req);
+                            return;
                         }
                     }
                 }
             }
+            resultAuthentication = AuthenticationMode.UnknownError;
+            SemaphoreRelease();
         }
 
         private void AttemptsRemainingHandler(object owner, c32cs_data data, bool result)
@@ -924,8 +929,8 @@ namespace CCTCommunicationsLib
             {
                 if (response.Name == "Read Block Time Remaining")
                 {
-                    // The waiter is released only after a successful read. A result that is true
-                    // but not successful leaves the caller waiting.
+                    // Only a successful read gives the block time. Any other answer ends the
+                    // exchange below with an unknown error.
                     Int32 minutes = 0;
                     c32cs_std_read_cell cellResponse = response as c32cs_std_read_cell;
                     if (cellResponse != null)
@@ -937,10 +942,13 @@ namespace CCTCommunicationsLib
                             resultAuthentication = AuthenticationMode.BlockedCyberSecurityTemporarily;
                             BlockedMinute = minutes;
                             SemaphoreRelease();
+                            return;
                         }
                     }
                 }
             }
+            resultAuthentication = AuthenticationMode.UnknownError;
+            SemaphoreRelease();
         }
 
         /// <summary>
@@ -991,9 +999,8 @@ namespace CCTCommunicationsLib
                 {
                     cdStdValue STdecoder = new cdStdValue();
                     Byte[] query = cellResponse.Courier_data;
-                    // Int32.Parse throws if the decoded text is not an integer, and this runs on
-                    // the response callback.
-                    return Int32.Parse(STdecoder.Decode_value(ref query).ToString());
+                    // Text that is not an integer reads as -1, like a failed read.
+                    return Int32.TryParse(Convert.ToString(STdecoder.Decode_value(ref query)), out Int32 colRef) ? colRef : -1;
                 }
             }
             return -1;

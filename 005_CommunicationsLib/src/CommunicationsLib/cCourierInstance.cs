@@ -56,8 +56,6 @@ namespace CommunicationsLib
 
         protected virtual void Dispose(bool disposing)
         {
-            // disposedValue is never set here, so a second Dispose call repeats the wait and
-            // dispose.
             if (!disposedValue)
             {
                 if (disposing)
@@ -74,6 +72,7 @@ namespace CommunicationsLib
                         C32CSInstance.Dispose();
                     }
                 }
+                disposedValue = true;
             }
         }
 

@@ -64,8 +64,7 @@ namespace CommunicationsLib
             PasswordEntryResult = eResponseCode.Unknown;
             
             DeviceAuthenticationProvider authenticationProvider = null;
-            // With no courier instance the provider stays null and the PerformPreProcessing call
-            // below throws NullReferenceException.
+            // With no courier instance there is no device to ask, so the result says so.
             if (m_CourierInstance != null)
             {
                 if (m_CSP40Rejuv)
@@ -82,6 +81,11 @@ namespace CommunicationsLib
                 authenticationProvider.IsCyberSecurityExist = CyberCellExists;
                 authenticationProvider.CSVersion = CSVersion;
                 authenticationProvider.IsCSEd3WithoutSAT = IsCSEd3WithoutSAT;
+            }
+            else
+            {
+                PasswordEntryResult = eResponseCode.NoDeviceConnection;
+                return;
             }
             // When pre-processing returns false no password is asked for and the result is OK.
             if (authenticationProvider.PerformPreProcessing())

@@ -123,5 +123,40 @@ namespace CSharpTests.Communications
             Assert.Equal(DialogResult.Cancel, result);
             Assert.True(openAfterOk);
         }
+
+        /// <summary>
+        /// RTS and RTS-on-send both on come back from the dialog as they went in; text pasted into
+        /// the fixed port box that is no number empties it, like a 0.
+        /// </summary>
+        [Fact]
+        public void Dialog_RtsWithRtsOnSendKept_PastedTextInFixedPortCleared()
+        {
+            var conn = ConnectionManager.GetConnectionParameters(ConnectionType.FrontSerial);
+            conn.ActiveRTS = conn.ActiveRTSOnSend = true;
+            var back = ConnectionManager.GetConnectionParameters(ConnectionType.FrontSerial);
+            string fixedPort = ProgramHost.Invoke(() =>
+            {
+                using (var dialog = new DialogConnections(conn, 0, false))
+                {
+                    dialog.GetConnectionFromMembers(back);
+                    TextBox box = ModalDriver.Field<TextBox>(dialog, "mFixedPort");
+                    box.Text = "port";
+                    return box.Text;
+                }
+            });
+            Assert.True(back.ActiveRTS);
+            Assert.True(back.ActiveRTSOnSend);
+            Assert.Equal(string.Empty, fixedPort);
+        }
+
+        [Fact]
+        public void Dialog_WithoutScheme_Opens()
+        {
+            Assert.Equal(3, ProgramHost.Invoke(() =>
+            {
+                using (var dialog = new DialogConnections())
+                    return ModalDriver.Field<ComboBox>(dialog, "comboBox_Schemas").Items.Count;
+            }));
+        }
     }
 }

@@ -19,15 +19,15 @@ namespace CSharpTests.Communications
     {
         /// <summary>
         /// Reloads the relay from the stand-in's data file; with a password, from a copy whose
-        /// relay password is that one.
+        /// relay password is that one, and with lines (sections of the data file) added at its end.
         /// </summary>
-        public static void Load(string password = null)
+        public static void Load(string password = null, string lines = null)
         {
             string file = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "relay.txt");
             if (password != null)
             {
                 string copy = Path.Combine(Path.GetTempPath(), "relay-005-tests.txt");
-                File.WriteAllText(copy, File.ReadAllText(file).Replace("password = AAAA", "password = " + password));
+                File.WriteAllText(copy, File.ReadAllText(file).Replace("password = AAAA", "password = " + password) + lines);
                 file = copy;
             }
             C32CSLib.C32.RelayFile = file;

@@ -51,5 +51,17 @@ namespace CSharpTests.Start
             Assert.Equal(string.Format("{0} V{1} {2}", name, ApplicationInfo.AssemblyReleaseVersionShort, ApplicationInfo.AssemblyConfiguration), state.Title);
             Assert.Equal(LanguageResources.GetString("FennoZaPx40UserProgrammableCurveTool"), state.GraphTab);
         }
+
+        /// <summary>
+        /// A key with its ampersand past the end of the translation gets it at the end.
+        /// </summary>
+        [Fact]
+        public void Language_AmpersandPastTranslation_GoesAtItsEnd()
+        {
+            ProgramHost.EnsureStarted();
+            string name = LanguageResources.GetString("LanguageNameNative") + "&";
+            Assert.Equal(name, LanguageResources.GetString("LanguageName&Native"));
+            Assert.Equal(name, LanguageResources.Manager.GetString("LanguageName&Native", LanguageResources.LanguageInfo));
+        }
     }
 }

@@ -110,7 +110,16 @@ namespace UserCurveTool.Languages
 
                     if (rm != null)
                     {
-                        var defaultLangName = rm.GetString("LanguageNameNative");
+                        string defaultLangName;
+                        try
+                        {
+                            defaultLangName = rm.GetString("LanguageNameNative");
+                        }
+                        catch (MissingManifestResourceException)
+                        {
+                            // The satellite assembly lacks the language's resources: no pack.
+                            continue;
+                        }
                         // Throws on a duplicate key, but folder names in one directory are already
                         // distinct.
                         mAvailableLanguages.Add(dir.Name, defaultLangName);

@@ -28,9 +28,9 @@ namespace UserCurveTool.Languages
                             value = base.GetString(newName);
                             if (value != null)
                             {
-                                // The index comes from the key, so in a translation shorter than
-                                // that index Insert throws.
-                                value = value.Insert(indexOfAmp, "&");
+                                // The index comes from the key; a translation shorter than that
+                                // index gets the ampersand at its end.
+                                value = value.Insert(System.Math.Min(indexOfAmp, value.Length), "&");
                             }
                         }
                     }
@@ -57,7 +57,7 @@ namespace UserCurveTool.Languages
                             value = base.GetString(newName, culture);
                             if (value != null)
                             {
-                                value = value.Insert(indexOfAmp, "&");
+                                value = value.Insert(System.Math.Min(indexOfAmp, value.Length), "&");
 
                                 return value;
                             }

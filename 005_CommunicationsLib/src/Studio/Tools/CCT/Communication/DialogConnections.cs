@@ -350,11 +350,11 @@ namespace Studio.Tools.CCT.Communication
                     return 8;
 
             }
-            // Matches the text "<n> bits" against items that ReinitDataBitsBox builds from the
+            // Matches the text "<n> <Bits>" against items that ReinitDataBitsBox builds from the
             // "Bits" resource. With no match, the selection is left as it was.
             set
             {
-                string str = value.ToString() + " bits";
+                string str = value.ToString() + " " + LanguageResources.GetString("Bits");
                 foreach (object item in boxDataBits.Items)
                 {
                     if (item.ToString().Equals(str))
@@ -376,11 +376,11 @@ namespace Studio.Tools.CCT.Communication
                 else
                     return 1;
             }
-            // Tries the singular "<n> bit" form first, then the plural. The items come from the
+            // Tries the singular "<n> <Bit>" form first, then the plural. The items come from the
             // "Bit" and "Bits" resources; with no match, the selection is unchanged.
             set
             {
-                string str = value.ToString() + " bit";
+                string str = value.ToString() + " " + LanguageResources.GetString("Bit");
                 foreach (object item in boxStopBits.Items)
                 {
                     if (item.ToString().Equals(str))
@@ -389,7 +389,7 @@ namespace Studio.Tools.CCT.Communication
                         return;
                     } 
                 }
-                str = value.ToString() + " bits";
+                str = value.ToString() + " " + LanguageResources.GetString("Bits");
                 foreach (object item in boxStopBits.Items)
                 {
                     if (item.ToString().Equals(str))
@@ -723,8 +723,9 @@ namespace Studio.Tools.CCT.Communication
             PrepareComponents();
             SetupMembersFromConnection(connParams);
             // The schema item index equals (int)ConnectionType, because ChangeLanguage inserts
-            // each item at that index. The guard skips the selection when a type has no item.
-            if (comboBox_Schemas.Items.Count > (int)connParams.Type)
+            // each item at that index. The guard skips the selection without a scheme or when a
+            // type has no item.
+            if (connParams != null && comboBox_Schemas.Items.Count > (int)connParams.Type)
                 comboBox_Schemas.SelectedItem = comboBox_Schemas.Items[(int)connParams.Type];
             mInitializationState = false;
         }
@@ -925,6 +926,8 @@ namespace Studio.Tools.CCT.Communication
                 mIPAddress.Enabled = true;
                 mBayAddress.Enabled = true;
                 mFixedPort.Enabled = true;
+                mCBDeviceAttached.Visible = true;
+                mCBDeviceAttached.Enabled = true;
 
             }
             else
@@ -1040,6 +1043,7 @@ namespace Studio.Tools.CCT.Communication
 
             // Bay addresses 1 to 254 as strings. BayAddress matches its value against these
             // strings and accepts the same range.
+            mBayAddress.Items.Clear();
             for (int i = 1; i < 255; ++i)
             {
                 mBayAddress.Items.Add(i.ToString());
@@ -1355,7 +1359,7 @@ namespace Studio.Tools.CCT.Communication
         /// <summary>
         /// Marshals to the UI thread when called from another thread. With RTS-on-send ticked, the
         /// RTS tick is saved in mOldActivateRTSState, then cleared and locked. Unticking restores
-        /// the saved tick and unlocks the box.
+        /// the saved tick and unlocks the box where the scheme lets it be edited.
         /// </summary>
         private void UpdateActivateRTSSignals()
         {
@@ -1367,14 +1371,16 @@ namespace Studio.Tools.CCT.Communication
             {
                 if (checkRTSOnSend.Checked == true)
                 {
-                    mOldActivateRTSState = checkRTS.Checked;
+                    // A disabled box is already cleared; its state is the one remembered.
+                    if (checkRTS.Enabled)
+                        mOldActivateRTSState = checkRTS.Checked;
                     checkRTS.Enabled = false;
                     checkRTS.Checked = false;
                 }
                 else
                 {
                     checkRTS.Checked = mOldActivateRTSState;
-                    checkRTS.Enabled = true;
+                    checkRTS.Enabled = mShowAll || mDefaultConn == null || ConnectionParameters.TestConnectionParameterType(mDefaultConn.TypeActiveRTS, ConnectionParameters.ParameterRequestType.EditableInProperties);
                 }
             }
         }
@@ -1499,7 +1505,7 @@ namespace Studio.Tools.CCT.Communication
 
             if (mFixedPort.TextLength == 0)
                 return;
-            if (Convert.ToInt32(mFixedPort.Text) <= 0)
+            if (!int.TryParse(mFixedPort.Text, out int port) || port <= 0)
             {
                 mStopPerformeFixedPort = true;
                 mFixedPort.Text = "";
