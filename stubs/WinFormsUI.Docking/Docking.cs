@@ -1,5 +1,5 @@
 // Stand-in for the WinFormsUI.Docking library (DockPanel, DockContent), written from its callers in
-// 004_StudioToolsCCT: only the members the program calls. Content forms are docked into the main
+// StudioToolsCCT: only the members the program calls. Content forms are docked into the main
 // window with plain Windows Forms: a Document fills what is left, side panes take their share.
 namespace WinFormsUI.Docking
 {
