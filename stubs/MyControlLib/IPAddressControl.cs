@@ -1,5 +1,5 @@
 // Stand-in for the MyControlLib IP address control, written from its caller in
-// 005_CommunicationsLib (DialogConnections): four number fields 0-255 read and written as one
+// CommunicationsLib (DialogConnections): four number fields 0-255 read and written as one
 // dotted quad through Text, with BorderStyle and ReadOnly.
 namespace MyControlLib
 {
