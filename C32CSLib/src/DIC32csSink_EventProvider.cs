@@ -96,13 +96,11 @@ namespace C32CSLib {
         /// subscribes. It also runs again after the last remove has released the connection point.
         /// </summary>
         private void Init() {
-            System.Runtime.InteropServices.ComTypes.IConnectionPoint tmpConnectionPoint = null;
             System.Guid tmpIID;
-            // Interface identifier of the outgoing sink interface, in Guid byte-array order. It
-            // must match what the component exposes, or FindConnectionPoint fails.
-            tmpIID = new System.Guid(new System.Byte[] { 158, 233, 105, 154, 111, 232, 93, 69, 185, 113, 53, 92, 17, 57, 150, 62 });
-            this.m_ConnectionPointContainer.FindConnectionPoint(ref tmpIID, out tmpConnectionPoint);
-            this.m_ConnectionPoint = ((System.Runtime.InteropServices.ComTypes.IConnectionPoint)(tmpConnectionPoint));
+            // Interface identifier of the outgoing sink interface. It must match what the
+            // component exposes, or FindConnectionPoint fails.
+            tmpIID = typeof(DIC32csSink).GUID;
+            this.m_ConnectionPointContainer.FindConnectionPoint(ref tmpIID, out this.m_ConnectionPoint);
             // A fresh list is created on every Init, so sinks from an earlier cycle are never
             // carried over.
             this.m_aEventSinkHelpers = new System.Collections.ArrayList();
@@ -119,11 +117,9 @@ namespace C32CSLib {
                         this.Init();
                     }
                     DIC32csSink_SinkHelper tmpSinkHelper = new DIC32csSink_SinkHelper();
-                    int tmpCookie = 0;
                     // If Advise throws, the lock is still released, and the sink is neither stored
                     // nor given a delegate.
-                    this.m_ConnectionPoint.Advise(tmpSinkHelper, out tmpCookie);
-                    tmpSinkHelper.m_dwCookie = tmpCookie;
+                    this.m_ConnectionPoint.Advise(tmpSinkHelper, out tmpSinkHelper.m_dwCookie);
                     tmpSinkHelper.m_ProgressDelegate = value;
                     this.m_aEventSinkHelpers.Add(tmpSinkHelper);
                 }
@@ -149,7 +145,7 @@ namespace C32CSLib {
                                 // Delegate equality compares target and method, so a new delegate
                                 // built from the same method on the same object still matches.
                                 if (((tmpSinkHelper.m_ProgressDelegate != null) 
-                                            && (tmpSinkHelper.m_ProgressDelegate.Equals(value) != false))) {
+                                            && (tmpSinkHelper.m_ProgressDelegate.Equals(value)))) {
                                     this.m_aEventSinkHelpers.RemoveAt(index);
                                     // The sink leaves the list before Unadvise. If Unadvise
                                     // throws, the sink is no longer tracked, but the lock is still
@@ -189,9 +185,7 @@ namespace C32CSLib {
                         this.Init();
                     }
                     DIC32csSink_SinkHelper tmpSinkHelper = new DIC32csSink_SinkHelper();
-                    int tmpCookie = 0;
-                    this.m_ConnectionPoint.Advise(tmpSinkHelper, out tmpCookie);
-                    tmpSinkHelper.m_dwCookie = tmpCookie;
+                    this.m_ConnectionPoint.Advise(tmpSinkHelper, out tmpSinkHelper.m_dwCookie);
                     tmpSinkHelper.m_DataCollectionFinishedDelegate = value;
                     this.m_aEventSinkHelpers.Add(tmpSinkHelper);
                 }
@@ -212,7 +206,7 @@ namespace C32CSLib {
                             do  {
                                 DIC32csSink_SinkHelper tmpSinkHelper = ((DIC32csSink_SinkHelper)(this.m_aEventSinkHelpers[index]));
                                 if (((tmpSinkHelper.m_DataCollectionFinishedDelegate != null) 
-                                            && (tmpSinkHelper.m_DataCollectionFinishedDelegate.Equals(value) != false))) {
+                                            && (tmpSinkHelper.m_DataCollectionFinishedDelegate.Equals(value)))) {
                                     this.m_aEventSinkHelpers.RemoveAt(index);
                                     this.m_ConnectionPoint.Unadvise(tmpSinkHelper.m_dwCookie);
                                     if ((tmpCount > 1)) {
@@ -244,9 +238,7 @@ namespace C32CSLib {
                         this.Init();
                     }
                     DIC32csSink_SinkHelper tmpSinkHelper = new DIC32csSink_SinkHelper();
-                    int tmpCookie = 0;
-                    this.m_ConnectionPoint.Advise(tmpSinkHelper, out tmpCookie);
-                    tmpSinkHelper.m_dwCookie = tmpCookie;
+                    this.m_ConnectionPoint.Advise(tmpSinkHelper, out tmpSinkHelper.m_dwCookie);
                     tmpSinkHelper.m_DataCollectionAbortedDelegate = value;
                     this.m_aEventSinkHelpers.Add(tmpSinkHelper);
                 }
@@ -267,7 +259,7 @@ namespace C32CSLib {
                             do  {
                                 DIC32csSink_SinkHelper tmpSinkHelper = ((DIC32csSink_SinkHelper)(this.m_aEventSinkHelpers[index]));
                                 if (((tmpSinkHelper.m_DataCollectionAbortedDelegate != null) 
-                                            && (tmpSinkHelper.m_DataCollectionAbortedDelegate.Equals(value) != false))) {
+                                            && (tmpSinkHelper.m_DataCollectionAbortedDelegate.Equals(value)))) {
                                     this.m_aEventSinkHelpers.RemoveAt(index);
                                     this.m_ConnectionPoint.Unadvise(tmpSinkHelper.m_dwCookie);
                                     if ((tmpCount > 1)) {
@@ -299,9 +291,7 @@ namespace C32CSLib {
                         this.Init();
                     }
                     DIC32csSink_SinkHelper tmpSinkHelper = new DIC32csSink_SinkHelper();
-                    int tmpCookie = 0;
-                    this.m_ConnectionPoint.Advise(tmpSinkHelper, out tmpCookie);
-                    tmpSinkHelper.m_dwCookie = tmpCookie;
+                    this.m_ConnectionPoint.Advise(tmpSinkHelper, out tmpSinkHelper.m_dwCookie);
                     tmpSinkHelper.m_TAPIMessageDelegate = value;
                     this.m_aEventSinkHelpers.Add(tmpSinkHelper);
                 }
@@ -322,7 +312,7 @@ namespace C32CSLib {
                             do  {
                                 DIC32csSink_SinkHelper tmpSinkHelper = ((DIC32csSink_SinkHelper)(this.m_aEventSinkHelpers[index]));
                                 if (((tmpSinkHelper.m_TAPIMessageDelegate != null) 
-                                            && (tmpSinkHelper.m_TAPIMessageDelegate.Equals(value) != false))) {
+                                            && (tmpSinkHelper.m_TAPIMessageDelegate.Equals(value)))) {
                                     this.m_aEventSinkHelpers.RemoveAt(index);
                                     this.m_ConnectionPoint.Unadvise(tmpSinkHelper.m_dwCookie);
                                     if ((tmpCount > 1)) {

@@ -9,7 +9,7 @@ namespace C32CSLib
     /// COM callback contract implemented by the host; the native component calls it by these GUID
     /// and DispIds, so changing either breaks the binding.
     /// </summary>
-    [ComImport, TypeLibType(4160), Guid("9A69E99C-E86F-455D-B971-355C1139963E")]
+    [ComImport, TypeLibType(TypeLibTypeFlags.FDual | TypeLibTypeFlags.FDispatchable), Guid("9A69E99C-E86F-455D-B971-355C1139963E")]
     public interface IC32csSink
     {
         [MethodImpl(MethodImplOptions.InternalCall), DispId(0x60020000)]
