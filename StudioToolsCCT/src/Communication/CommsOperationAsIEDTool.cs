@@ -214,8 +214,7 @@ namespace Studio.Tools.CCT.Communication
 
         private bool CheckCompatibility()
         {
-            bool eResult = Check_compatibility(true);
-            return eResult;
+            return Check_compatibility(true);
         }
 
         /// <summary>

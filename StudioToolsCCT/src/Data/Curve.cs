@@ -298,9 +298,7 @@ namespace Studio.Tools.CCT.Data
                 // marker or spaces.
                 string highTemp = NameHigh.PadRight(CURVE_NAME_LOW_LENGTH, PADING_CHAR);
 
-                string retVal = lowName + highTemp;
-
-                return retVal;
+                return lowName + highTemp;
             }
 
             set
@@ -342,9 +340,7 @@ namespace Studio.Tools.CCT.Data
                 // The high half is always blank here, unlike NameLowHighFormated.
                 string highTemp = string.Empty.PadRight(CURVE_NAME_LOW_LENGTH, PADING_CHAR);
 
-                string retVal = lowName + highTemp;
-
-                return retVal;
+                return lowName + highTemp;
             }
         }
         #endregion

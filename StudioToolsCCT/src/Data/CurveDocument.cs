@@ -468,9 +468,7 @@ namespace Studio.Tools.CCT.Data
                 return -1;
             }
             
-            int result =cv.SetTemplateMemberByName(templateName);
-
-            return result;
+            return cv.SetTemplateMemberByName(templateName);
         }
 
         /// <summary>

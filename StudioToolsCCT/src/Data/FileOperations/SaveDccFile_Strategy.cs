@@ -184,9 +184,7 @@ namespace Studio.Tools.CCT.Data.FileOperations
             }
             // The X part is padded to 12 characters, left-aligned, so the Y values line up in a
             // column.
-            string strRes = replaceCoordFormats(string.Format("    {0,-12}", cp.X.ToString() + CORD_SEPARATOR), 0) + replaceCoordFormats(cp.Y.ToString(), 1);
-
-            return strRes;
+            return replaceCoordFormats(string.Format("    {0,-12}", cp.X.ToString() + CORD_SEPARATOR), 0) + replaceCoordFormats(cp.Y.ToString(), 1);
         }
 
         #region ISaveCurveStrategy Members

@@ -1449,8 +1449,7 @@ namespace Studio.Tools.CCT.View.GraphView
             string myReplaceChar = CR.ToString() + LF.ToString();
             char newChar = ' ';	// --> spce
             // --> " "
-            string tmpStr = text.Replace(myReplaceChar, newChar.ToString());
-            return tmpStr;
+            return text.Replace(myReplaceChar, newChar.ToString());
         }
 
         #endregion
