@@ -142,7 +142,7 @@ namespace Studio.Tools.CCT
                 // closed.
                 graphForm.Close();
 
-                if (graphForm.Visible == true)
+                if (graphForm.Visible)
                     e.Cancel = true; //Cancel the form close, because the user didn't save or discard the document
             }
 

@@ -108,7 +108,7 @@ namespace Studio.Tools.CCT.Communication
             OperationResult = eResult;
             // Execute does nothing unless this flag is set, so a failed Initialise leaves later
             // transfers as no-ops.
-            m_InitOK = eResult == eResponseCode.ECOMMSOK ? true : false;
+            m_InitOK = eResult == eResponseCode.ECOMMSOK;
 
             return m_InitOK;
         }

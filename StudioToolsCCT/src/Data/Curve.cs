@@ -637,7 +637,7 @@ namespace Studio.Tools.CCT.Data
             get
             {
                 string retVal = string.Empty;
-                if (string.IsNullOrEmpty(FileDir) == true)
+                if (string.IsNullOrEmpty(FileDir))
                 {
                     retVal = FileName;
                 }
@@ -927,7 +927,7 @@ namespace Studio.Tools.CCT.Data
         {
             get
             {
-                if (string.IsNullOrEmpty(mVersion) == true)
+                if (string.IsNullOrEmpty(mVersion))
                     return string.Empty;
 
                 try
@@ -1041,7 +1041,7 @@ namespace Studio.Tools.CCT.Data
             get
             {
                 // A curve without a shadow parent counts as a user curve.
-                return (null == ShadowParent) ? true : false;
+                return null == ShadowParent;
             }
         }
 

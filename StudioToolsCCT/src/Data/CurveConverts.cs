@@ -31,7 +31,7 @@ namespace Studio.Tools.CCT.Data
             {
                 try
                 {
-                    if (useDot == true)
+                    if (useDot)
                     {
                         ret = Convert.ToDouble(value, dotProvider);
                     }
@@ -44,7 +44,7 @@ namespace Studio.Tools.CCT.Data
                 }
                 catch
                 {
-                    if (useDot == true)
+                    if (useDot)
                     {
                         ret = Convert.ToDouble(value);
                         useDot = false;

@@ -234,7 +234,7 @@ namespace Studio.Tools.CCT.Data
             
 
             string desc = String.Empty;
-            if (String.IsNullOrEmpty(curveName) == true)
+            if (String.IsNullOrEmpty(curveName))
             {
                 desc = LanguageResources.GetString("NewCurve");
             }
@@ -288,7 +288,7 @@ namespace Studio.Tools.CCT.Data
                     pFormula.Constants["Q"] = x;
                     double y = 0;
                     if (pFormula.DMTstate == false ||
-                        ((modeDeclining == false && x < pFormula.DMTx) || (modeDeclining == true && x > pFormula.DMTx)))
+                        ((modeDeclining == false && x < pFormula.DMTx) || (modeDeclining && x > pFormula.DMTx)))
                     {
                         try
                         {

@@ -129,7 +129,7 @@ namespace Studio.Tools.CCT.Data
             }
             set
             {
-                if (String.IsNullOrEmpty(value) == true)
+                if (String.IsNullOrEmpty(value))
                 {
                     mFileName = String.Empty;
                     return;
@@ -146,7 +146,7 @@ namespace Studio.Tools.CCT.Data
             }
             set
             {
-                if (String.IsNullOrEmpty(value) == true)
+                if (String.IsNullOrEmpty(value))
                 {
                     mFileDirectory = String.Empty;
                     return;
@@ -328,7 +328,7 @@ namespace Studio.Tools.CCT.Data
         public double EvaluateFormula()
         {
             // An invalid formula evaluates to 0 without calling Evaluate.
-            if (mIsValid == true)
+            if (mIsValid)
             {
                 double result;
                 try
@@ -358,7 +358,7 @@ namespace Studio.Tools.CCT.Data
         {
             //--- retrieve the current file fullpath wherever it was assigned, else return an error code
             string szRes = this.FileFullPath;
-            if (String.IsNullOrEmpty(szRes) == true)
+            if (String.IsNullOrEmpty(szRes))
             {
                 return -1;
             }
@@ -458,7 +458,7 @@ namespace Studio.Tools.CCT.Data
         {
             // retrieve the current file fullpath wherever it was assigned, else return an error code
             string szRes = FileFullPath;
-            if (String.IsNullOrEmpty(szRes) == true)
+            if (String.IsNullOrEmpty(szRes))
             {
                 return -1;
             }

@@ -1522,7 +1522,7 @@ namespace Studio.Tools.CCT.View.GraphView
             Point mousePosition = Curveslist.PointToClient(Control.MousePosition);
             if (Curveslist.SelectedItems.Count > 0)
             {
-                if (true == Curveslist.SelectedItems[0].GetBounds(ItemBoundsPortion.Entire).Contains(mousePosition)
+                if (Curveslist.SelectedItems[0].GetBounds(ItemBoundsPortion.Entire).Contains(mousePosition)
                     && 18 < mousePosition.X && MouseButtons.None != Control.MouseButtons && !mRefreshingCheckedRow)
                 {
                     e.NewValue = e.CurrentValue;

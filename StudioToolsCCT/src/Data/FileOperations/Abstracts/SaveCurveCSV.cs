@@ -101,7 +101,7 @@ namespace Studio.Tools.CCT.Data.FileOperations.Abstracts
 
             string filePath = Cv.FilePath;
 
-            if (String.IsNullOrEmpty(filePath) == true)
+            if (String.IsNullOrEmpty(filePath))
             {
                 return -2;
             }
@@ -207,7 +207,7 @@ namespace Studio.Tools.CCT.Data.FileOperations.Abstracts
                 dataLine = GetDataLine(cp);
                 // GetDataLine may set the cancel flag, so it is checked before each line is
                 // written.
-                if (mOperationCancelled == true)
+                if (mOperationCancelled)
                 {
                     return -1;
                 }
