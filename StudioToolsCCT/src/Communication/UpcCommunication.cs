@@ -385,7 +385,7 @@ namespace Studio.Tools.CCT.Communication
         /// </summary>
         public eResponseCode ChangeCellValue(UInt16 cellAddress, string cellValue)
         {
-            return ChangeCellValue_Base((ushort)cellAddress
+            return ChangeCellValue_Base(cellAddress
                                    , 24
                                    , Convert.ToByte(cellValue.ToString().Length)
                                    , cellValue);
@@ -396,7 +396,7 @@ namespace Studio.Tools.CCT.Communication
         /// </summary>
         protected eResponseCode ChangeCellValue(UInt16 cellAddress, Int16 cellValue)
         {
-            return ChangeCellValue_Base((ushort)cellAddress
+            return ChangeCellValue_Base(cellAddress
                                    , 36
                                    , Convert.ToByte(2)
                                    , cellValue);
@@ -407,7 +407,7 @@ namespace Studio.Tools.CCT.Communication
         /// </summary>
         protected eResponseCode ChangeCellValue(UInt16 cellAddress, int valueIndex)
         {
-            return ChangeCellValue_Base((ushort)cellAddress
+            return ChangeCellValue_Base(cellAddress
                                    , 80
                                    , Convert.ToByte(valueIndex.ToString().Length)
                                    , valueIndex);
