@@ -114,7 +114,7 @@ namespace Studio.Tools.CCT.Communication
             // BF06 is read at its own address, and a failed read leaves no earlier value to parse.
             mBF06CellValue = 0;
             this.ReadValue_ResetToDefault();
-            this.ReadCellValue(0xBF06);
+            this.ReadCellValue(BF06_CELL_ADDRESS);
             try
             {
                 // A read failure or a value that does not parse leaves the base at 0, so relative
