@@ -553,7 +553,7 @@ namespace Studio.Tools.CCT.Communication
                 return;
             }
 
-            string suffixTempConst = LanguageResources.GetString("Curve") + " ";
+            string curveNamePrefix = LanguageResources.GetString("Curve") + " ";
 
             ResetSubdomain(targetControl);
 
@@ -562,7 +562,7 @@ namespace Studio.Tools.CCT.Communication
             // Adds "Curve 1".."Curve 4" after the placeholder, giving combo indexes 1..4.
             for (int i = 1; i <= NUMBER_OF_SUBDOMAINS_SUPPORTED; ++i)
             {
-                targetControl.Items.Add(suffixTempConst + i.ToString());
+                targetControl.Items.Add(curveNamePrefix + i.ToString());
             }
 
             targetControl.EndUpdate();
@@ -626,8 +626,8 @@ namespace Studio.Tools.CCT.Communication
             short p)
         {
             String lowByte = Convert.ToString(p & byteMask);
-            String higByte = Convert.ToString((p >> 8) & byteMask);
-            return String.Format("{0}.{1}", higByte, lowByte);
+            String highByte = Convert.ToString((p >> 8) & byteMask);
+            return String.Format("{0}.{1}", highByte, lowByte);
         }
 
         /// <summary>

@@ -296,9 +296,9 @@ namespace Studio.Tools.CCT.Data
                 string lowName = NameLow.PadRight(CURVE_NAME_LOW_LENGTH, PADING_CHAR);
                 // The result is always 32 characters: 16 for the name and 16 for the "Extracted"
                 // marker or spaces.
-                string highTemp = NameHigh.PadRight(CURVE_NAME_LOW_LENGTH, PADING_CHAR);
+                string highName = NameHigh.PadRight(CURVE_NAME_LOW_LENGTH, PADING_CHAR);
 
-                return lowName + highTemp;
+                return lowName + highName;
             }
 
             set
@@ -338,9 +338,9 @@ namespace Studio.Tools.CCT.Data
                 // Setup LowName with ' ' characters to 16 bytes.
                 string lowName = NameLow.PadRight(CURVE_NAME_LOW_LENGTH, PADING_CHAR);
                 // The high half is always blank here, unlike NameLowHighFormated.
-                string highTemp = string.Empty.PadRight(CURVE_NAME_LOW_LENGTH, PADING_CHAR);
+                string highName = string.Empty.PadRight(CURVE_NAME_LOW_LENGTH, PADING_CHAR);
 
-                return lowName + highTemp;
+                return lowName + highName;
             }
         }
         #endregion

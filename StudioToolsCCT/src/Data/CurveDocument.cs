@@ -263,7 +263,7 @@ namespace Studio.Tools.CCT.Data
             XML_CurveDefinitionItem cd = cv.Template.CurveDefinition;
             
              
-            int ii = 0;
+            int pointIndex = 0;
             foreach (Xml_RangeItem range in cd.Points.Ranges)
             {
                 int j = 0;
@@ -318,8 +318,8 @@ namespace Studio.Tools.CCT.Data
 
                     // Tags hold running indices across all ranges, which lets CompareTo order
                     // points that share the same X.
-                    cv.Points.Add(new CurvePoint(x, y, ii.ToString()));
-                    ii++;
+                    cv.Points.Add(new CurvePoint(x, y, pointIndex.ToString()));
+                    pointIndex++;
                 }
                 
             }
