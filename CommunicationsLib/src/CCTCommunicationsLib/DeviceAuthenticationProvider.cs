@@ -796,7 +796,7 @@ namespace CCTCommunicationsLib
                     c32cs_std_read_cell cellResponse = response as c32cs_std_read_cell;
                     if (cellResponse != null)
                     {
-                        if (true == cellResponse.Request_Successful)
+                        if (cellResponse.Request_Successful)
                         {
                             Byte[] query = cellResponse.Courier_data;
                             UserRole = STdecoder.Decode_value(ref query).ToString();
@@ -812,7 +812,7 @@ namespace CCTCommunicationsLib
 
         private void ReadColumnRefHandler(object owner, c32cs_data data, bool result)
         {
-            if (result == true)
+            if (result)
             {
                 c32cs.Ic32cs_Request response = owner as c32cs.Ic32cs_Request;
                 if (response != null)
@@ -875,7 +875,7 @@ namespace CCTCommunicationsLib
                     c32cs_std_read_cell cellResponse = response as c32cs_std_read_cell;
                     if (cellResponse != null)
                     {
-                        if (true == cellResponse.Request_Successful)
+                        if (cellResponse.Request_Successful)
                         {
                             Byte[] query = cellResponse.Courier_data;
                             attempts = Int32.Parse(STdecoder.Decode_value(ref query).ToString());
@@ -935,7 +935,7 @@ namespace CCTCommunicationsLib
                     c32cs_std_read_cell cellResponse = response as c32cs_std_read_cell;
                     if (cellResponse != null)
                     {
-                        if (true == cellResponse.Request_Successful)
+                        if (cellResponse.Request_Successful)
                         {
                             Byte[] query = cellResponse.Courier_data;
                             minutes = Int32.Parse(STdecoder.Decode_value(ref query).ToString());
@@ -979,7 +979,7 @@ namespace CCTCommunicationsLib
                     c32cs_std_read_cell cellResponse = response as c32cs_std_read_cell;
                     if (cellResponse != null)
                     {
-                        if (true == cellResponse.Request_Successful)
+                        if (cellResponse.Request_Successful)
                         {
                             Byte[] query = cellResponse.Courier_data;
                             Int32 al = Int32.Parse(STdecoder.Decode_value(ref query).ToString());
@@ -995,7 +995,7 @@ namespace CCTCommunicationsLib
 
             if (cellResponse != null)
             {
-                if (true == cellResponse.Request_Successful)
+                if (cellResponse.Request_Successful)
                 {
                     cdStdValue STdecoder = new cdStdValue();
                     Byte[] query = cellResponse.Courier_data;

@@ -609,7 +609,7 @@ namespace Studio.Tools.CCT.Communication
                 {
                     mBayAddress.SelectedIndex = 0;
                 }
-                if (this.mCBDeviceAttached.Checked == false)
+                if (!this.mCBDeviceAttached.Checked)
                     return 0;
                 else
                     return Convert.ToInt32(mBayAddress.SelectedItem);
@@ -1369,7 +1369,7 @@ namespace Studio.Tools.CCT.Communication
             }
             else
             {
-                if (checkRTSOnSend.Checked == true)
+                if (checkRTSOnSend.Checked)
                 {
                     // A disabled box is already cleared; its state is the one remembered.
                     if (checkRTS.Enabled)
@@ -1526,7 +1526,7 @@ namespace Studio.Tools.CCT.Communication
 
             if (ConnectionParameters.TestOrConnectionParameterType(mDefaultConn.TypeIPAddress, ConnectionParameters.ParameterRequestType.Enabled | ConnectionParameters.ParameterRequestType.Visible))
             {
-                if (mCBDeviceAttached.Checked == true)
+                if (mCBDeviceAttached.Checked)
                     mLblIPAddress.Text = LanguageResources.GetString("&BayAddress") + ":";
                 else
                     mLblIPAddress.Text = LanguageResources.GetString("&IPAddress") + ":";
