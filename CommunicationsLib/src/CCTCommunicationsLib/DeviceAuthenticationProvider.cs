@@ -548,7 +548,7 @@ namespace CCTCommunicationsLib
 
             /* Username writing */
             {
-                Byte[] value = new ceStdValue().Encode_value(24, (byte)user.Length, user); ;
+                Byte[] value = new ceStdValue().Encode_value(cdTypes.TYPE_ASCII_TEXT, (byte)user.Length, user);
                 c32cs_std_write_cell request = new c32cs_std_write_cell("Write User Name Cell", iedAddress, 0xF1, value);
                 request.Response += new c32cs.Ic32cs_Request.ResponseEventHandler(WriteUserNameHandler);
                 Object req = request;
@@ -583,7 +583,7 @@ namespace CCTCommunicationsLib
 
             // Response code 8 means the device could not be reached. For any request other than
             // the two password tries, this throws on the callback thread.
-            if (data.c32cs_response_code == 8)
+            if (data.c32cs_response_code == c32cs.C32CS_COMM_ERROR)
             {
                 DeviceFoundResult = false;
                 resultAuthentication = AuthenticationMode.NoDeviceConnection;
@@ -610,7 +610,7 @@ namespace CCTCommunicationsLib
                     // BlockedTimeRemainingHandler, or a failed read in the chain, ends it.
                     return;
                 }
-                else if (data.c32cs_response_code == 1041 && IsCyberSecurityExist)
+                else if (data.c32cs_response_code == c32cs.C32CS_NO_VERIFY && IsCyberSecurityExist)
                 {
                     c32cs_std_read_cell request = new c32cs_std_read_cell("Read Attempts Remaining", iedAddress, 0xBF12);
                     request.Response += new c32cs.Ic32cs_Request.ResponseEventHandler(ReadColumnRefHandler);
@@ -645,7 +645,7 @@ namespace CCTCommunicationsLib
         {
             if (!result)
             {
-                if (data.c32cs_response_code == 8)
+                if (data.c32cs_response_code == c32cs.C32CS_COMM_ERROR)
                 {
                     DeviceFoundResult = false;
                     resultAuthentication = AuthenticationMode.NoDeviceConnection;
@@ -667,7 +667,7 @@ namespace CCTCommunicationsLib
                 {
                     // Encoding type 24 takes the string length as a byte, so the salt must stay
                     // under 256 characters. The 16-character salt fits.
-                    var value = STencoderSA.Encode_value(24, (byte)msalt.Length, msalt);
+                    var value = STencoderSA.Encode_value(cdTypes.TYPE_ASCII_TEXT, (byte)msalt.Length, msalt);
                     c32cs_std_write_cell request = new c32cs_std_write_cell("Write Salt", iedAddress, 0xE5, value);
                     request.Response += new c32cs.Ic32cs_Request.ResponseEventHandler(WriteSaltHandler);
                     Object req = request;
@@ -684,7 +684,7 @@ namespace CCTCommunicationsLib
         {
             if (!result)
             {
-                if (data.c32cs_response_code == 8)
+                if (data.c32cs_response_code == c32cs.C32CS_COMM_ERROR)
                 {
                     DeviceFoundResult = false;
                     resultAuthentication = AuthenticationMode.NoDeviceConnection;
@@ -719,7 +719,7 @@ namespace CCTCommunicationsLib
         {
             if (!result)
             {
-                if (data.c32cs_response_code == 8)
+                if (data.c32cs_response_code == c32cs.C32CS_COMM_ERROR)
                 {
                     DeviceFoundResult = false;
                     resultAuthentication = AuthenticationMode.NoDeviceConnection;
@@ -734,7 +734,7 @@ namespace CCTCommunicationsLib
                     SemaphoreRelease();
                     return;
                 }
-                else if (data.c32cs_response_code == 1041) //1041
+                else if (data.c32cs_response_code == c32cs.C32CS_NO_VERIFY)
                 {
                     c32cs_std_read_cell requestA = new c32cs_std_read_cell("Read Attempts Remaining", iedAddress, 0xBF12);
                     requestA.Response += new c32cs.Ic32cs_Request.ResponseEventHandler(ReadColumnRefHandler);
@@ -766,14 +766,14 @@ namespace CCTCommunicationsLib
         {
             if (!result)
             {
-                if (data.c32cs_response_code == 8)
+                if (data.c32cs_response_code == c32cs.C32CS_COMM_ERROR)
                 {
                     DeviceFoundResult = false;
                     resultAuthentication = AuthenticationMode.NoDeviceConnection;
                     SemaphoreRelease();
                     return;
                 }
-                else if (data.c32cs_response_code == 1041) //1041
+                else if (data.c32cs_response_code == c32cs.C32CS_NO_VERIFY)
                 {
                     c32cs_std_read_cell requestA = new c32cs_std_read_cell("Read Attempts Remaining", iedAddress, 0xBF12);
                     requestA.Response += new c32cs.Ic32cs_Request.ResponseEventHandler(ReadColumnRefHandler);
@@ -851,7 +851,7 @@ namespace CCTCommunicationsLib
         {
             if (!result)
             {
-                if (data.c32cs_response_code == 8)
+                if (data.c32cs_response_code == c32cs.C32CS_COMM_ERROR)
                 {
                     DeviceFoundResult = false;
                     resultAuthentication = AuthenticationMode.NoDeviceConnection;
@@ -905,13 +905,13 @@ namespace CCTCommunicationsLib
                 Int64 error = data.c32cs_response_code;
                 switch (error)
                 {
-                    case 8:
+                    case c32cs.C32CS_COMM_ERROR:
                         DeviceFoundResult = false;
                         resultAuthentication = AuthenticationMode.NoDeviceConnection;
                         break;
                     // Response code 273 on the block-time read is treated as a permanent block for
                     // this user.
-                    case 273:
+                    case c32cs.C32CS_NO_CODE:
                         resultAuthentication = AuthenticationMode.BlockedCyberSecurityPermanently;
                         break;
                     default:
@@ -959,7 +959,7 @@ namespace CCTCommunicationsLib
         {
             if (!result)
             {
-                if (data.c32cs_response_code == 8)
+                if (data.c32cs_response_code == c32cs.C32CS_COMM_ERROR)
                 {
                     DeviceFoundResult = false;
                     resultAuthentication = AuthenticationMode.NoDeviceConnection;
