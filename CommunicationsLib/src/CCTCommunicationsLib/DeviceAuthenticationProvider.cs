@@ -826,7 +826,7 @@ namespace CCTCommunicationsLib
                     {
                         if (response.Name == "Read Attempts Remaining")
                         {
-                            c32cs_std_read_cell request = new c32cs_std_read_cell("Read Attempts Remaining", iedAddress, (Int32)(colRefResult | 0x11)); //col 11 is # attepmts cell for cyberSecurity
+                            c32cs_std_read_cell request = new c32cs_std_read_cell("Read Attempts Remaining", iedAddress, colRefResult | 0x11); //col 11 is # attepmts cell for cyberSecurity
                             request.Response += new c32cs.Ic32cs_Request.ResponseEventHandler(AttemptsRemainingHandler);
                             Object req = request;
                             instance.C32CSInstance.Add_request(ref req);
@@ -834,7 +834,7 @@ namespace CCTCommunicationsLib
                         }
                         else if (response.Name == "Read Block Time Remaining")
                         {
-                            c32cs_std_read_cell request = new c32cs_std_read_cell("Read Block Time Remaining", iedAddress, (Int32)(colRefResult | 0x12)); //col 12 is the min die count for cyberSecurity
+                            c32cs_std_read_cell request = new c32cs_std_read_cell("Read Block Time Remaining", iedAddress, colRefResult | 0x12); //col 12 is the min die count for cyberSecurity
                             request.Response += new c32cs.Ic32cs_Request.ResponseEventHandler(BlockedTimeRemainingHandler);
                             Object req = request;
                             instance.C32CSInstance.Add_request(ref req);
