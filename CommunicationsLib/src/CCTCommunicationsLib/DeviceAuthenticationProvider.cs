@@ -504,13 +504,13 @@ namespace CCTCommunicationsLib
         private void Try_encrypt_Rejuv_pw_Courier(string user, string password)
         {
             // The password goes in as the text to hash and the user name as the salt, so the first
-            // hash depends on both. The variable names are swapped relative to their contents.
-            StringBuilder userName = new StringBuilder(password);                           
+            // hash depends on both.
+            StringBuilder userPassword = new StringBuilder(password);                       
             StringBuilder userSalt = new StringBuilder(user);                               
             StringBuilder hash = new StringBuilder(100);                                    
             StringBuilder hmesg = new StringBuilder(100);                                   
 
-            if (HashedPassword.Encrypt(userName, (uint)userName.Length, userSalt, hash) != 0)
+            if (HashedPassword.Encrypt(userPassword, (uint)userPassword.Length, userSalt, hash) != 0)
             {
                 resultAuthentication = AuthenticationMode.UnknownError;
                 SemaphoreRelease();
