@@ -11,11 +11,10 @@ namespace CCTCommunicationsLib
     {
         public static ConnectionParametersAsSettings GetPreferedConnectionParams()
         {
-            int p = Settings.Default.Options_ConnectionTypePreferred;
             ConnectionParametersAsSettings ret = null;
             // The stored int is cast without a range check; a value outside the enum still yields
             // front serial parameters.
-            ret = GetConnectionParameters((ConnectionParametersAsSettings.ConnectionType)p);
+            ret = GetConnectionParameters((ConnectionParametersAsSettings.ConnectionType)Settings.Default.Options_ConnectionTypePreferred);
             if (ret != null)
                 ret.LoadSettings();
             return ret;
