@@ -1307,11 +1307,11 @@ namespace Studio.Tools.CCT.Communication
         /// can be cast back to the type. Items must be added in ascending type order. Any exception
         /// from Insert is ignored, and that item is left out.
         /// </summary>
-        private void AddSchemaItemToSchemasComboBox(System.Resources.ResourceManager rm, ConnectionParametersAsSettings.ConnectionType type, string p)
+        private void AddSchemaItemToSchemasComboBox(System.Resources.ResourceManager rm, ConnectionParametersAsSettings.ConnectionType type, string resourceKey)
         {
             try
             {
-                this.comboBox_Schemas.Items.Insert((int)type, " " + rm.GetString(p));
+                this.comboBox_Schemas.Items.Insert((int)type, " " + rm.GetString(resourceKey));
             }
             catch (Exception)
             {
