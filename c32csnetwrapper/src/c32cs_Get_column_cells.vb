@@ -68,7 +68,7 @@ Public Class c32cs_Get_column_cells
         Dim data_array As New ArrayList
         Dim comms_response As New c32cs_data
         ' Starting at 7 forces at least one fetch call.
-        Dim l_return As Long = 7
+        Dim l_return As Long = C32CS_ANOTHER_IN_PROGRESS
         Dim l_expected_length As Object = Nothing
 
         comms_response.c32cs_response_code = pEngine.GetColumnTextAndValues(mAddress, mCol)
@@ -76,7 +76,7 @@ Public Class c32cs_Get_column_cells
         If mSuccess Then
             ' Repeats while the engine returns 7, the "another function in progress" code. Any
             ' other value ends it, and only 0 is success.
-            Do While l_return = 7
+            Do While l_return = C32CS_ANOTHER_IN_PROGRESS
                 l_return = pEngine.GetColumnTextAndValuesData(mCell_refs, mCell_text, mCell_values)
                 mSuccess = IIf(l_return = 0, True, False)
             Loop

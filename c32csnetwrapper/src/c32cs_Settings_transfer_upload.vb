@@ -321,7 +321,7 @@ Public Class c32cs_Settings_transfer_upload
 						If mSuccess = False Then
 							' These three statuses count as a readable cell without limits, not as
 							' a failure; any other status fails the cell.
-							If mLast_Status = 1297L Or mLast_Status = 529L Or mLast_Status = 1809L Then
+							If mLast_Status = C32CS_NO_SETTING Or mLast_Status = C32CS_NO_DATA Or mLast_Status = C32CS_LOCAL_OPERATOR Then
 								mSuccess = True
 							End If
 						End If

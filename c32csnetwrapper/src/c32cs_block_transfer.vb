@@ -419,7 +419,7 @@ Public MustInherit Class c32cs_block_transfer
             Return True
         Else
             'Check for no reference
-            If mLast_Status = 529 Then
+            If mLast_Status = C32CS_NO_DATA Then
                 ' A failed read with status 529 is reported as success with an empty
                 ' reference. Any other failure returns False.
                 Reference = String.Empty

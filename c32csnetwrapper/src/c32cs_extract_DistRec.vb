@@ -202,12 +202,12 @@ Partial Public Class c32cs_extract_DistRec
         If mSuccess Then
             ' Seeding with 7 forces at least one call. The loop ends only when the engine
             ' returns a code other than 7, polling every 5 ms.
-            Req_data.c32cs_response_code = 7
+            Req_data.c32cs_response_code = LAYER_F_ANOTHER_FUNCTION_IN_PROGRESS
             'If request has to be resubmitted - retry with request resubmission
-            While (Req_data.c32cs_response_code = 7)
+            While (Req_data.c32cs_response_code = LAYER_F_ANOTHER_FUNCTION_IN_PROGRESS)
                 Req_data.c32cs_response_code = CType(pEngine, IC32v2).GetDisturbanceRecordConfigurationData(mRecord_data.Generic_refs, mRecord_data.Generic_data, mRecord_data.Analogue_channels, mRecord_data.Binary_channels)
                 'Request submission delay
-                If (Req_data.c32cs_response_code = 7) Then
+                If (Req_data.c32cs_response_code = LAYER_F_ANOTHER_FUNCTION_IN_PROGRESS) Then
                     System.Threading.Thread.Sleep(5)
                 End If
             End While
@@ -237,12 +237,12 @@ Partial Public Class c32cs_extract_DistRec
 
         'Extract record values
         If mSuccess Then
-            Req_data.c32cs_response_code = 7
+            Req_data.c32cs_response_code = LAYER_F_ANOTHER_FUNCTION_IN_PROGRESS
             'If request has to be resubmitted - retry with request resubmission
-            While (Req_data.c32cs_response_code = 7)
+            While (Req_data.c32cs_response_code = LAYER_F_ANOTHER_FUNCTION_IN_PROGRESS)
                 Req_data.c32cs_response_code = CType(pEngine, IC32v2).GetDisturbanceRecordValuesData(mRecord_data.Channel_refs, mRecord_data.Channel_data)
                 'Request submission delay
-                If (Req_data.c32cs_response_code = 7) Then
+                If (Req_data.c32cs_response_code = LAYER_F_ANOTHER_FUNCTION_IN_PROGRESS) Then
                     System.Threading.Thread.Sleep(5)
                 End If
             End While

@@ -59,7 +59,7 @@ Public Class c32cs_Get_column_headings
         Dim data_array As New ArrayList
         Dim comms_response As New c32cs_data
         ' Starting at 7 forces at least one data call.
-        Dim l_return As Long = 7
+        Dim l_return As Long = C32CS_ANOTHER_IN_PROGRESS
         Dim l_cell_text As Object = Nothing
 
         comms_response.c32cs_response_code = pEngine.GetColumnHeadings(mAddress)
@@ -67,7 +67,7 @@ Public Class c32cs_Get_column_headings
         If mSuccess Then
             ' 7 is the engine's "another function in progress" code. Any other value ends the
             ' loop, and only 0 counts as success.
-            Do While l_return = 7
+            Do While l_return = C32CS_ANOTHER_IN_PROGRESS
                 l_return = pEngine.GetColumnHeadingsData(mCell_refs, mCell_text)
                 mSuccess = IIf(l_return = 0, True, False)
             Loop

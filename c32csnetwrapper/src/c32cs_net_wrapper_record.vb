@@ -115,10 +115,10 @@ Public Class c32cs_extract_events
             eventData.Error_description = My.Resources.C32CS_DATA_ERR_ENG_NO_ERROR
         Else
             ' Manage specific error codes.
-            If (eventData.c32cs_response_code = 2321) Then
+            If (eventData.c32cs_response_code = C32CS_INVALID_CMD) Then
                 eventData.Error_number = c32cs_data.c32cs_data_ERROR.ERR_NOT_SUPPORTED
                 eventData.Error_description = My.Resources.C32CS_DATA_ERR_ENG_NOT_SUPPORTED
-            ElseIf (eventData.c32cs_response_code = 529) Then ' No records to extract
+            ElseIf (eventData.c32cs_response_code = C32CS_NO_DATA) Then ' No records to extract
                 eventData.Error_number = c32cs_data.c32cs_data_ERROR.ERR_NO_EVENTS
                 eventData.Error_description = My.Resources.C32CS_DATA_ERR_ENG_NO_EVENTS
             Else
@@ -512,7 +512,7 @@ Public Class c32cs_upload_fault_record
                 ' Any other failure stops the loop and fails the whole request.
                 If (Read_cell_strings(pEngine, mAddress, mCell_refs(lIndx), arrStrings)) Then
                     mCell_strs(lIndx) = arrStrings
-                ElseIf (mLast_Status <> 14) Then
+                ElseIf (mLast_Status <> LAYER_F_DATA_NOT_READY) Then
                     error_status = mLast_Status
                     Exit For
                 End If

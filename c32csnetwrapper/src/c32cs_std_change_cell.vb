@@ -237,7 +237,7 @@ Public Class c32cs_std_read_cell_limits
             If mSuccess = False Then
                 ' Status 14 from the string read still counts as success. The four limit
                 ' entries are then returned with no fifth entry.
-                If mLast_Status = 14 Then mSuccess = True
+                If mLast_Status = LAYER_F_DATA_NOT_READY Then mSuccess = True
             Else
                 String_data.Add(mStrings)
             End If
@@ -424,7 +424,7 @@ Public Class c32cs_std_reset_cell
         mSuccess = IIf(data_arr.c32cs_response_code = 0 Or data_arr.c32cs_response_code = 1, True, False)
 
         'Status
-        If data_arr.c32cs_response_code = 7 Then
+        If data_arr.c32cs_response_code = C32CS_ANOTHER_IN_PROGRESS Then
             ' Response 7 is checked first so it gets its own error number, though it shares
             ' the general description. Since it is neither 0 nor 1, mSuccess is already False
             ' here.
@@ -436,7 +436,7 @@ Public Class c32cs_std_reset_cell
         Else
             ' 1297 is the only failure code mapped to a specific error number. All other codes
             ' give ERR_GENERAL.
-            If data_arr.c32cs_response_code = 1297 Then
+            If data_arr.c32cs_response_code = C32CS_NO_SETTING Then
                 data_arr.Error_number = c32cs_data.c32cs_data_ERROR.ERR_NOT_RESETABLE
                 data_arr.Error_description = My.Resources.C32CS_DATA_ERR_ENG_NOT_RESETABLE
             Else

@@ -131,7 +131,7 @@ Public MustInherit Class c32cs_std_read_write
             try_count += 1
             ' Only status 8 is retried, immediately, up to three calls in total. For 8, 8, 8 the
             ' loop stops after the third call and reports failure.
-            If mLast_Status <> 8 Or try_count >= 3 Then
+            If mLast_Status <> C32CS_COMM_ERROR Or try_count >= 3 Then
                 keep_going = False
             End If
         Loop
@@ -150,7 +150,7 @@ Public MustInherit Class c32cs_std_read_write
         Do While keep_going
             mLast_Status = pEngine.ChangeSetting(Relay_address, Cell_ref, Cell_data)
             try_count += 1
-            If mLast_Status <> 8 Or try_count >= 3 Then
+            If mLast_Status <> C32CS_COMM_ERROR Or try_count >= 3 Then
                 keep_going = False
             End If
         Loop
