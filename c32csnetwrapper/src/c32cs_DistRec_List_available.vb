@@ -199,7 +199,7 @@ Public Class c32cs_DistRec_List_available
         Disturbance_rec_no_cell = Extraction_col Or 10
 
         'Write the record id number to read
-        data = stand_value.Encode_value(40, 2, Record_number)
+        data = stand_value.Encode_value(cdTypes.TYPE_SIGNED_INT, 2, Record_number)
 
         ' The write selects which record the following reads describe, so it must precede
         ' them. A failed write yields an empty string, which stops the listing.

@@ -387,7 +387,7 @@ Public Class c32cs_Settings_transfer_upload
 
 							' Type 1 marks a cell stored with limits and type 2 one without; every
 							' stored cell gets exactly one type entry.
-							mCell_data.Cell_type.Add(1)
+							mCell_data.Cell_type.Add(CELL_TYPE_SETTING)
 						Else
 							mCell_data.Cell_def_val.Add(Nothing)
 							mCell_data.Cell_min.Add(Nothing)
@@ -395,7 +395,7 @@ Public Class c32cs_Settings_transfer_upload
 							mCell_data.Cell_step.Add(Nothing)
 							mCell_data.Cell_mult.Add(Nothing)
 
-							mCell_data.Cell_type.Add(2)
+							mCell_data.Cell_type.Add(CELL_TYPE_DATA)
 						End If
 
 						If Cell_strings.Count > 0 Then

@@ -201,7 +201,7 @@ Public MustInherit Class c32cs_records
                     Dim value_list As ArrayList
                     If (null_value.Is_null_value(CType(Analogue_channels(Channel_number)(ANA_CHANNEL_UNITS_OFFSET), Byte()))) Then
                         'ANA-UNITS Cell is not supported, take the units from the scaling cell where it holds them
-                        If cd_value.Get_Courier_data_type(CType(Analogue_channels(Channel_number)(ANA_CHANNEL_SCALING_OFFSET), Byte())) = 44 Then
+                        If cd_value.Get_Courier_data_type(CType(Analogue_channels(Channel_number)(ANA_CHANNEL_SCALING_OFFSET), Byte())) = cdTypes.TYPE_COURIER_NUMBER Then
                             value_list = CType(cd_value.Decode_value(Analogue_channels(Channel_number)(ANA_CHANNEL_SCALING_OFFSET)), ArrayList)
                             Return CStr(value_list.Item(1))
                         End If
@@ -224,7 +224,7 @@ Public MustInherit Class c32cs_records
                     Dim value_list As ArrayList
                     ' For a type 44 cell only the numeric item 0 is used. Any other type is
                     ' converted whole.
-                    If cd_value.Get_Courier_data_type(CType(Analogue_channels(Channel_number)(ANA_CHANNEL_SCALING_OFFSET), Byte())) = 44 Then
+                    If cd_value.Get_Courier_data_type(CType(Analogue_channels(Channel_number)(ANA_CHANNEL_SCALING_OFFSET), Byte())) = cdTypes.TYPE_COURIER_NUMBER Then
                         value_list = CType(cd_value.Decode_value(Analogue_channels(Channel_number)(ANA_CHANNEL_SCALING_OFFSET)), ArrayList)
                         Return Convert_number_to_string(value_list.Item(0))
                     End If
@@ -240,7 +240,7 @@ Public MustInherit Class c32cs_records
                 If Channel_number < Analogue_channels.Length Then
                     Dim cd_value As New cdStdValue
                     Dim value_list As ArrayList
-                    If cd_value.Get_Courier_data_type(CType(Analogue_channels(Channel_number)(ANA_CHANNEL_SKEW_OFFSET), Byte())) = 44 Then
+                    If cd_value.Get_Courier_data_type(CType(Analogue_channels(Channel_number)(ANA_CHANNEL_SKEW_OFFSET), Byte())) = cdTypes.TYPE_COURIER_NUMBER Then
                         value_list = CType(cd_value.Decode_value(Analogue_channels(Channel_number)(ANA_CHANNEL_SKEW_OFFSET)), ArrayList)
                         Return Convert_number_to_string(value_list.Item(0))
                     End If
@@ -256,7 +256,7 @@ Public MustInherit Class c32cs_records
                 If Channel_number < Analogue_channels.Length Then
                     Dim cd_value As New cdStdValue
                     Dim value_list As ArrayList
-                    If cd_value.Get_Courier_data_type(CType(Analogue_channels(Channel_number)(ANA_CHANNEL_MIN_OFFSET), Byte())) = 44 Then
+                    If cd_value.Get_Courier_data_type(CType(Analogue_channels(Channel_number)(ANA_CHANNEL_MIN_OFFSET), Byte())) = cdTypes.TYPE_COURIER_NUMBER Then
                         value_list = CType(cd_value.Decode_value(Analogue_channels(Channel_number)(ANA_CHANNEL_MIN_OFFSET)), ArrayList)
                         Return Convert_number_to_string(value_list.Item(0))
                     End If
@@ -272,7 +272,7 @@ Public MustInherit Class c32cs_records
                 If Channel_number < Analogue_channels.Length Then
                     Dim cd_value As New cdStdValue
                     Dim value_list As ArrayList
-                    If cd_value.Get_Courier_data_type(CType(Analogue_channels(Channel_number)(ANA_CHANNEL_MAX_OFFSET), Byte())) = 44 Then
+                    If cd_value.Get_Courier_data_type(CType(Analogue_channels(Channel_number)(ANA_CHANNEL_MAX_OFFSET), Byte())) = cdTypes.TYPE_COURIER_NUMBER Then
                         value_list = CType(cd_value.Decode_value(Analogue_channels(Channel_number)(ANA_CHANNEL_MAX_OFFSET)), ArrayList)
                         Return Convert_number_to_string(value_list.Item(0))
                     End If

@@ -379,7 +379,7 @@ Partial Public MustInherit Class c32cs_settings_transfer
                     Append_strings = True
                 Else
                     ' If this is a DATA cell and has a values list then grab it
-                    If Cell_data.Cell_vals.Item(I) IsNot Nothing AndAlso CType(Cell_data.Cell_vals.Item(I), Byte())(0) <> 24 Then
+                    If Cell_data.Cell_vals.Item(I) IsNot Nothing AndAlso CType(Cell_data.Cell_vals.Item(I), Byte())(0) <> cdTypes.TYPE_ASCII_TEXT Then
                         Append_strings = True
                     End If
                 End If

@@ -10,7 +10,7 @@
     Public Function Is_binary_flag_data(ByVal Courier_data() As Byte) As Boolean
         ' Only byte 0 is checked against 0x20, the same type code Encode_value uses for binary
         ' flags. An empty array throws IndexOutOfRangeException.
-        Return IIf(Courier_data(TYPE_OFFSET) = &H20, True, False)
+        Return IIf(Courier_data(TYPE_OFFSET) = cdTypes.TYPE_BINARY_FLAGS, True, False)
     End Function
 
     ''' <summary>Function to determine the state of a bit in a binary flag object</summary>

@@ -34,19 +34,19 @@ Public Class ceStdValue
         ' The .NET type of Courier_value must suit the type code. 0x2C expects an ArrayList of
         ' {number, unit string}, and any other code throws.
         Select Case Courier_Type
-            Case &H1C
+            Case cdTypes.TYPE_ASCII_PASSWORD
                 fByte = Encode_ASCII_Password(Courier_Type, Courier_Length, CType(Courier_value, String))
-            Case &H18
+            Case cdTypes.TYPE_ASCII_TEXT
                 fByte = Encode_ASCII_text(Courier_Type, Courier_Length, CType(Courier_value, String))
-            Case &H20
+            Case cdTypes.TYPE_BINARY_FLAGS
                 fByte = Encode_binary_flags(Courier_Type, Courier_Length, CType(Courier_value, String))
-            Case &H24
+            Case cdTypes.TYPE_UNSIGNED_INT
                 fByte = Encode_unsigned_integer(Courier_Type, Courier_Length, CType(Courier_value, UInt32))
-            Case &H28
+            Case cdTypes.TYPE_SIGNED_INT
                 fByte = Encode_signed_integer(Courier_Type, Courier_Length, CType(Courier_value, Int32))
-            Case &H2C
+            Case cdTypes.TYPE_COURIER_NUMBER
                 fByte = Encode_Courier_number(Courier_Type, Courier_Length, CType(Courier_value, ArrayList))
-            Case &H50
+            Case cdTypes.TYPE_INDEXED_STRING
                 fByte = Encode_indexed_string(Courier_Type, Courier_Length, CType(Courier_value, UInt32))
             Case Else
                 Throw New Exception("ceStdValue::Encode_value() was passed unsupported Courier type 0x" & Hex(Courier_Type) & "...")
