@@ -358,7 +358,7 @@ Imports System.Text.RegularExpressions
                                     dtCourierTime(2), _
                                     dtCourierTime(3))
 
-        Return (CStr(strOutput))
+        Return (strOutput)
     End Function
 
     ' Max Range to be considered as Ringing stable
@@ -384,9 +384,9 @@ Imports System.Text.RegularExpressions
 
         ' Pad out the digits
         If (Courier_data.Exponent >= -1) _
-           And (Courier_data.Exponent < CInt(SUPPORTED_PRECISION)) Then
+           And (Courier_data.Exponent < SUPPORTED_PRECISION) Then
             ' First do full width presentation (0.1 if required)
-            If Produce_SigFig_Digits_and_round(Courier_data, CInt(SUPPORTED_PRECISION)) Then
+            If Produce_SigFig_Digits_and_round(Courier_data, SUPPORTED_PRECISION) Then
                 ' A carry turned 9.99.. into 10.0, so one more whole digit.
                 Courier_data.DP_Offset += 1
                 Courier_data.Exponent += 1
@@ -394,9 +394,9 @@ Imports System.Text.RegularExpressions
             ' Only exponents 0 to 2 after rounding are printed plainly, e.g. 123.456 A gives 123.5
             ' A. Four digits appear because the digit loop runs to Sig_digits inclusive.
             If (Courier_data.Exponent >= 0) _
-                And (Courier_data.Exponent < CInt(SUPPORTED_PRECISION)) Then
+                And (Courier_data.Exponent < SUPPORTED_PRECISION) Then
                 Process_Courier_data_common = False
-                Truncate_and_pad(Courier_data, CInt(SUPPORTED_PRECISION))
+                Truncate_and_pad(Courier_data, SUPPORTED_PRECISION)
                 Add_Decimal_Point(Courier_data)
             End If
         End If
@@ -407,16 +407,16 @@ Imports System.Text.RegularExpressions
             Courier_data.Exponent = Original_exponent
 
             Make_exp_multiple_of_three(Courier_data)
-            If Produce_SigFig_Digits_and_round(Courier_data, CInt(SUPPORTED_PRECISION)) Then
+            If Produce_SigFig_Digits_and_round(Courier_data, SUPPORTED_PRECISION) Then
                 Courier_data.DP_Offset += 1
                 ' The carry added a whole digit. At three or more whole digits, the point moves to
                 ' the front and the exponent steps up by three, so 999.96 A gives .1000kA.
-                If Courier_data.DP_Offset >= CInt(SUPPORTED_PRECISION) Then
+                If Courier_data.DP_Offset >= SUPPORTED_PRECISION Then
                     Courier_data.DP_Offset = 0
                     Courier_data.Exponent += 3
                 End If
             End If
-            Truncate_and_pad(Courier_data, CInt(SUPPORTED_PRECISION))
+            Truncate_and_pad(Courier_data, SUPPORTED_PRECISION)
             Add_Decimal_Point(Courier_data)
         End If
 

@@ -293,7 +293,7 @@ Public MustInherit Class c32cs_records
                 ' channels. If Channel_data has fewer entries than that, the result is negative.
                 ana_channel_offset = 1 + Analogue_channels.Length
                 packed_channel_count = Channel_data.Length
-                Return CInt(packed_channel_count - ana_channel_offset)
+                Return packed_channel_count - ana_channel_offset
             End Get
         End Property
         'Method to decode and return the time value for the sample number

@@ -287,7 +287,7 @@ Imports System.Math
             ' addressed by having a Decode_integer(bRequired_result as byte) function
             '-----------------------------------------------------------------------------------------------
             For block_length = 2 To 2 + (Courier_value(1) - 1)
-                inverted_Value(block_length) = CType(Courier_value(block_length), Byte)
+                inverted_Value(block_length) = Courier_value(block_length)
             Next
 
         End If

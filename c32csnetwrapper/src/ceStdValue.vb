@@ -67,7 +67,7 @@ Public Class ceStdValue
         'Returns the data byte array used to set server data to the requested value.
         'Used as a convenience for updating an existing data byte array.
 
-        Return Encode_value(Old_Courier_data(0), Old_Courier_data(1), CType(Courier_value, Object))
+        Return Encode_value(Old_Courier_data(0), Old_Courier_data(1), Courier_value)
 
     End Function
 
