@@ -63,13 +63,10 @@ Public Class c32cs_Time_synch
 	Private Function Get_date_time_Courier_frame(ByVal The_date As Date) As Byte()
 
 		Dim SystemDateAndTime As ceDateTime = New ceDateTime
-		Dim Courier_frame() As Byte
 
 		' mSummer_time is read when the frame is built during Execute, so changing Summer_time
 		' after construction still takes effect.
-		Courier_frame = SystemDateAndTime.Encode_DateTime(The_date, mSummer_time)
-
-		Return Courier_frame
+		Return SystemDateAndTime.Encode_DateTime(The_date, mSummer_time)
 
 	End Function
 

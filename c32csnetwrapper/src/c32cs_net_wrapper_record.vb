@@ -634,15 +634,12 @@ Public Class c32cs_get_DistRec_availability
     ''' </summary>
     ''' <param name="pEngine">C32 calculation engine object </param>
     Public Sub Execute(ByRef pEngine As C32CSLib.C32) Implements c32cs.Ic32cs_Request.Execute
-        Dim status As Long
         Dim eventData As c32cs_data = New c32cs_data ' to hold response and data
 
 
         ' The engine fills mAvailability. Only status 0 puts it in eventData.Data, but the
         ' Availability property returns whatever is held.
-        status = pEngine.TestAvailableDisturbanceRecord(mAddress, mAvailability)
-
-        eventData.c32cs_response_code = status
+        eventData.c32cs_response_code = pEngine.TestAvailableDisturbanceRecord(mAddress, mAvailability)
 
         mSuccess = IIf((eventData.c32cs_response_code = 0), True, False)
         If (mSuccess) Then

@@ -39,9 +39,8 @@ Imports System.Math
     Public Function Decode_cell_reference(ByVal Courier_value() As Byte) As Integer
         ' CInt before the shift is required: on a Byte, VB masks the shift count to 0-7, so << 8
         ' would not shift at all. Example: column &H0A and row &H05 give &H0A05 = 2565.
-        Dim cellReference As Integer = (CInt(Me.Decode_column_reference(Courier_value)) << 8) + _
+        Return (CInt(Me.Decode_column_reference(Courier_value)) << 8) + _
             Me.Decode_row_reference(Courier_value)
-        Return cellReference
     End Function
 
 End Class

@@ -5,10 +5,7 @@ Public Class ceCellReference
     ''' </summary>
     Public Function Encoded_cell_reference(ByVal Col As Byte, ByVal Row As Byte) As Integer
 
-        Dim nECell As Integer
-
-        nECell = (CInt(Col) << 8) + Row 'Shifts the Col value 8 bits and adds the row value to make it in the form 0xC5R7
-        Return nECell
+        Return (CInt(Col) << 8) + Row 'Shifts the Col value 8 bits and adds the row value to make it in the form 0xC5R7
 
     End Function
 
