@@ -117,7 +117,7 @@ Public Class c32cs_DistRec_List_available
         mSuccess = Read_cell_value(pEngine, mAddress, CELL_REF_DR_EXT_COL, Extr_col_db)
 
         If mSuccess Then
-            Dim temp1 As New ArrayList
+            Dim limits As New ArrayList
             Dim celref As New cdCell_reference
 
             ' Or 1 sets the low bits of the decoded reference. The limits of that cell give
@@ -125,16 +125,16 @@ Public Class c32cs_DistRec_List_available
             Extraction_col = celref.Decode_cell_reference(Extr_col_db) Or 1
 
             'read cell limits for Record extraction column
-            mSuccess = Read_cell_limits(pEngine, mAddress, Extraction_col, temp1)
+            mSuccess = Read_cell_limits(pEngine, mAddress, Extraction_col, limits)
 
 
             If mSuccess Then
                 Dim stand_value As New cdStdValue
 
                 ' Items 1 and 2 of the limits are taken as min and max; item 0 is not used.
-                Min = stand_value.Decode_value(temp1.Item(1))
+                Min = stand_value.Decode_value(limits.Item(1))
 
-                Max = stand_value.Decode_value(temp1.Item(2))
+                Max = stand_value.Decode_value(limits.Item(2))
 
 
                 ' The range is inclusive. If Max is below Min no record is read and an empty
@@ -183,7 +183,7 @@ Public Class c32cs_DistRec_List_available
     Private Function Compile_record_info(ByRef pEngine As C32, ByVal Extraction_col As Integer, ByVal Record_number As Integer) As String
         Dim Disturbance_rec_no_cell As Integer
         Dim Disturbance_rec_no As Integer
-        Dim temp As Long
+        Dim write_status As Long
 
         Dim initial_record As String = Record_number.ToString & ","
         Dim stand_value As New ceStdValue
@@ -203,7 +203,7 @@ Public Class c32cs_DistRec_List_available
 
         ' The write selects which record the following reads describe, so it must precede
         ' them. A failed write yields an empty string, which stops the listing.
-        If Not Write_cell_value(pEngine, mAddress, record_no_cell, data, temp) Then
+        If Not Write_cell_value(pEngine, mAddress, record_no_cell, data, write_status) Then
             Return String.Empty
         End If
 

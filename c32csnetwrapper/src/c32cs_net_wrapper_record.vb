@@ -246,7 +246,7 @@ Public Class c32cs_upload_events
         Dim arrStrings As ArrayList
 
         Dim dataEvent As ArrayList
-        Dim dataEvent2 As Event_data
+        Dim uploadedEvent As Event_data
 
         ' Get event range.
         Event_range = New ArrayList
@@ -323,11 +323,11 @@ Public Class c32cs_upload_events
                 dataEvent.Add(bytEvtVal)
                 dataEvent.Add(bytEvtValDecode)
                 dataEvent.Add(arrStrings)
-                dataEvent2 = New Event_data
-                dataEvent2.eSource = Event_data.EVENT_SOURCE.SOURCE_UPLOAD
-                dataEvent2.eData = dataEvent
+                uploadedEvent = New Event_data
+                uploadedEvent.eSource = Event_data.EVENT_SOURCE.SOURCE_UPLOAD
+                uploadedEvent.eData = dataEvent
 
-                mEvents.Add(dataEvent2)
+                mEvents.Add(uploadedEvent)
             Next
         Else
             ' The failure code from reading the cell limits becomes the response code.

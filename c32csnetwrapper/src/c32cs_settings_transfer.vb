@@ -759,14 +759,14 @@ Public Class c32cs_Settings_transfer_download
                     Relay_reported = Left(Relay_reported, Modified_device.Length)
 
                     ' Modify 1 of the 2 models where a ? has been set, so as to get a direct match
-                    Dim arr1() As Char = Modified_device.ToCharArray
-                    Dim arr2() As Char = Relay_reported.ToCharArray
+                    Dim Device_chars() As Char = Modified_device.ToCharArray
+                    Dim Reported_chars() As Char = Relay_reported.ToCharArray
 
-                    For J As Integer = 0 To arr2.GetUpperBound(0)
-                        If arr1(J) = "?"c Then arr2(J) = "?"c
+                    For J As Integer = 0 To Reported_chars.GetUpperBound(0)
+                        If Device_chars(J) = "?"c Then Reported_chars(J) = "?"c
                     Next J
 
-                    Relay_reported = New String(arr2)
+                    Relay_reported = New String(Reported_chars)
 
                     If Relay_reported = Modified_device Then
                         mSuccess = True

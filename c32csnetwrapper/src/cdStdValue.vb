@@ -205,7 +205,7 @@ Imports System.Math
 
         Dim i As Integer
         Dim BlockMultiplier As UInt32
-        Dim InteractionValue As UInt32 = 0
+        Dim DecodedValue As UInt32 = 0
 
         '-----------------------------------------------------------------------
         ' Set each value into the result dealing with the possible presence of
@@ -233,11 +233,11 @@ Imports System.Math
             ' &H27 + &H02 * 256 = 551.
             BlockMultiplier = CType(IIf(block_length > 0, 1 << (block_length * 8), 1), UInt32)
 
-            InteractionValue = InteractionValue + (Courier_value(2 + block_length) * BlockMultiplier)
+            DecodedValue = DecodedValue + (Courier_value(2 + block_length) * BlockMultiplier)
 
         End While
 
-        Return InteractionValue
+        Return DecodedValue
 
     End Function
 
