@@ -266,7 +266,7 @@ Public MustInherit Class c32cs_block_transfer
     ''' </summary>
     Private Function xfer_Prepare_for_transfer(ByVal Command As Object, ByVal Acknowledgement As Object) As Boolean
         Dim pCourier_data As ArrayList, Setting_val() As Byte, Payload_val() As Byte, Cell_ref As Integer
-        Dim pEncoder As ceStdValue, Response As Long, pCopier As cdStdValue, mData As Object
+        Dim pEncoder As ceStdValue, Response As Long, pCopier As cdStdValue, Command_reply As Object
 
         'Setting
         pCourier_data = New ArrayList
@@ -293,13 +293,13 @@ Public MustInherit Class c32cs_block_transfer
 
                 ' It starts at 1, which is neither an acknowledgement used here nor 7 or more,
                 ' so the loop always reads the cell at least once.
-                mData = 1
+                Command_reply = 1
                 pCopier = New cdStdValue
                 ' The loop ends only on the acknowledgement, on a decoded value of 7 or more,
                 ' or on a failed read. Other values below 7 keep it polling.
-                While mData <> Acknowledgement And mData < 7
+                While Command_reply <> Acknowledgement And Command_reply < 7
                     If Read_cell_value(mEngine, mAddress, Cell_ref, Setting_val) Then
-                        mData = pCopier.Decode_value(Setting_val)
+                        Command_reply = pCopier.Decode_value(Setting_val)
                     Else
                         Return False
                     End If
@@ -307,7 +307,7 @@ Public MustInherit Class c32cs_block_transfer
 
                 ' A value of 7 or more always gives False, because every acknowledgement
                 ' passed in is below 7.
-                Return IIf(mData = Acknowledgement, True, False)
+                Return IIf(Command_reply = Acknowledgement, True, False)
             Else
                 Return False
             End If
@@ -449,7 +449,7 @@ Public MustInherit Class c32cs_block_transfer
     ''' </summary>
     Private Function xfer_Finalise_transfer(ByVal Command As Object, ByVal Acknowledgement As Object) As Boolean
         Dim pCourier_data As ArrayList, Setting_val() As Byte, Payload_val() As Byte, Cell_ref As Integer
-        Dim pEncoder As ceStdValue, Response As Long, pCopier As cdStdValue, mData As Object
+        Dim pEncoder As ceStdValue, Response As Long, pCopier As cdStdValue, Command_reply As Object
 
         'Setting
         pCourier_data = New ArrayList
@@ -475,17 +475,17 @@ Public MustInherit Class c32cs_block_transfer
             If Write_cell_value(mEngine, mAddress, Cell_ref, Payload_val, Response) Then
                 ' Starting at 1 forces at least one read, because 1 is neither 6 nor 7 or
                 ' more.
-                mData = 1
+                Command_reply = 1
                 pCopier = New cdStdValue
-                While mData <> Acknowledgement And mData < 7
+                While Command_reply <> Acknowledgement And Command_reply < 7
                     If Read_cell_value(mEngine, mAddress, Cell_ref, Setting_val) Then
-                        mData = pCopier.Decode_value(Setting_val)
+                        Command_reply = pCopier.Decode_value(Setting_val)
                     Else
                         Return False
                     End If
                 End While
 
-                Return IIf(mData = Acknowledgement, True, False)
+                Return IIf(Command_reply = Acknowledgement, True, False)
             Else
                 Return False
             End If
