@@ -1802,7 +1802,7 @@ namespace Studio.Tools.CCT.View.GraphView
                 opResult = -1;
             }
 
-            presenter.CellAddress = 0x18;
+            presenter.CellAddress = Communication.UpcCommunication.REFERENCE_ADDRESS;
             presenter.Execute(Communication.ExecuteCommandTag.ReceiveCellFrom);
             string newName = presenter.ReceivedCellValue;
 
