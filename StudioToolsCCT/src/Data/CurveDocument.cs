@@ -288,7 +288,7 @@ namespace Studio.Tools.CCT.Data
                     pFormula.Constants["Q"] = x;
                     double y = 0;
                     if (pFormula.DMTstate == false ||
-                        ((modeDeclining == false && x < pFormula.DMTx) || (modeDeclining && x > pFormula.DMTx)))
+                        ((!modeDeclining && x < pFormula.DMTx) || (modeDeclining && x > pFormula.DMTx)))
                     {
                         try
                         {
