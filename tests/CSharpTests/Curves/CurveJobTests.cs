@@ -60,14 +60,16 @@ namespace CSharpTests.Curves
         }
 
         /// <summary>
-        /// Types the values into the details pane's points table, one cell edit after another.
+        /// Types the values into the details pane's points table from its new row on, one cell edit
+        /// after another.
         /// </summary>
         private static void TypePoints(params double[] values)
         {
             var grid = Field<DataGridView>(Info, "mPointsGrid");
+            int first = grid.Rows.Count - 1;
             for (int i = 0; i < values.Length; i++)
             {
-                grid.CurrentCell = grid.Rows[i / 2].Cells[i % 2];
+                grid.CurrentCell = grid.Rows[first + i / 2].Cells[i % 2];
                 grid.BeginEdit(true);
                 grid.EditingControl.Text = values[i].ToString();
                 grid.EndEdit();
@@ -147,6 +149,19 @@ namespace CSharpTests.Curves
             Assert.Equal(40, curve.ShadowCurve.Points.Count);
             Assert.Equal(4.5, curve.ShadowCurve.Points.Single(p => Math.Abs(p.X - 3) < 1e-9).Y, 9);
             Assert.True(ProgramHost.Invoke(() => Plotted(curve) && Plotted(curve.ShadowCurve)));
+
+            // A point typed after a language switch joins those typed before it.
+            Func<string, ToolStripItem> language = tag => Field<ToolStripMenuItem>(Graph, "menuItem_Language").DropDownItems.Cast<ToolStripItem>().Single(i => (string)i.Tag == tag);
+            try
+            {
+                Run(() => { language("de-DE").PerformClick(); TypePoints(30, 0.25); });
+                Assert.Equal(new[] { 1d, 2, 10, 20, 30 }, curve.Points.Select(p => p.X));
+                Assert.Equal(new[] { 10, 5, 1, 0.5, 0.25 }, curve.Points.Select(p => p.Y));
+            }
+            finally
+            {
+                Run(() => language("en-GB").PerformClick());
+            }
         }
 
         [Fact]

@@ -183,6 +183,7 @@ namespace Studio.Tools.CCT.View.InfoView
             }
 
             // Rows with both values make the points, numbered in table order and then sorted by Q.
+            // Their values are held as numbers, as loaded ones are, so they outlive a language change.
             mCurve.Points.Clear();
             foreach (DataGridViewRow row in mPointsGrid.Rows)
             {
@@ -191,6 +192,8 @@ namespace Studio.Tools.CCT.View.InfoView
                     && double.TryParse(Convert.ToString(row.Cells[0].Value), NumberStyles.Float, CultureInfo.CurrentCulture, out x)
                     && double.TryParse(Convert.ToString(row.Cells[1].Value), NumberStyles.Float, CultureInfo.CurrentCulture, out y))
                 {
+                    row.Cells[0].Value = x;
+                    row.Cells[1].Value = y;
                     mCurve.Points.Add(new CurvePoint(x, y, mCurve.Points.Count));
                 }
             }
