@@ -162,6 +162,20 @@ namespace CSharpTests.Curves
             {
                 Run(() => language("en-GB").PerformClick());
             }
+
+            // A row deleted with Delete, and a row with an emptied value, leave the curve.
+            Run(() =>
+            {
+                var grid = Field<DataGridView>(Info, "mPointsGrid");
+                grid.ClearSelection();
+                grid.Rows[1].Selected = true;
+                Call(grid, "ProcessDeleteKey", Keys.Delete);
+                grid.CurrentCell = grid.Rows[0].Cells[1];
+                grid.BeginEdit(true);
+                grid.EditingControl.Text = string.Empty;
+                grid.EndEdit();
+            });
+            Assert.Equal(new[] { 10d, 20, 30 }, curve.Points.Select(p => p.X));
         }
 
         [Fact]

@@ -175,6 +175,26 @@ namespace Studio.Tools.CCT.View.InfoView
             }
         }
 
+        private void mPointsGrid_DataError(object sender, DataGridViewDataErrorEventArgs e)
+        {
+            // Mono parses an edit by the type of the value held, before validating it, so an edited
+            // number comes here when its text is empty, which takes its point out, or is no number.
+            if (!mPointsGrid.IsCurrentCellInEditMode)
+            {
+                return;
+            }
+            if (0 == Convert.ToString(mPointsGrid.CurrentCell.EditedFormattedValue).Length)
+            {
+                mPointsGrid.CancelEdit();
+                mPointsGrid.CurrentCell.Value = null;
+                mPointsGrid_PointsChanged(sender, e);
+            }
+            else
+            {
+                mPointsGrid.Rows[e.RowIndex].ErrorText = LanguageResources.GetString("ValueIsNotANumber");
+            }
+        }
+
         private void mPointsGrid_PointsChanged(object sender, EventArgs e)
         {
             if (mUpdating || null == mCurve || mPointsGrid.ReadOnly)
@@ -359,7 +379,8 @@ namespace Studio.Tools.CCT.View.InfoView
             mPointsGrid.Dock = DockStyle.Fill;
             mPointsGrid.CellValidating += mPointsGrid_CellValidating;
             mPointsGrid.CellEndEdit += mPointsGrid_PointsChanged;
-            mPointsGrid.UserDeletedRow += mPointsGrid_PointsChanged;
+            mPointsGrid.DataError += mPointsGrid_DataError;
+            mPointsGrid.RowsRemoved += mPointsGrid_PointsChanged;
 
             ClientSize = new Size(400, 463);
             Controls.Add(mPointsGrid);
